@@ -1,0 +1,6 @@
+Imports IntraSell_DLL
+
+Public Class AbstractClient
+
+
+End Class
