@@ -1,9 +1,9 @@
-Imports BravaTra_DLL
-Imports BravaTra_Net_Base.dsAdressen
-Imports BravaTra_Net_Base.dsAdressenTableAdapters
+Imports IntraSell_DLL
+Imports IntraSell_Net_Base.dsAdressen
+Imports IntraSell_Net_Base.dsAdressenTableAdapters
 Imports System.Text
 Imports MySql.Data.MySqlClient
-Imports BravaTra_Net_Base.ModuleGlobal
+Imports IntraSell_Net_Base.ModuleGlobal
 
 Public Module ImportAdressen
     Function ImportCustomer(ExtSystem As String, customer As DataRow, deliverAddress As DataRow) As Integer
@@ -14,9 +14,9 @@ Public Module ImportAdressen
         Dim taAdressListe As New dsAdressen.ofadressenDataTable()
         Dim taWeitere As New ofadressen_weitereTableAdapter
         Dim taAdressSettings As New ofadressen_settingsTableAdapter
-        taAdress.Connection = bravatra.MySQLConn
-        taWeitere.Connection = bravatra.MySQLConn
-        taAdressSettings.Connection = bravatra.MySQLConn
+        taAdress.Connection = intrasell.MySQLConn
+        taWeitere.Connection = intrasell.MySQLConn
+        taAdressSettings.Connection = intrasell.MySQLConn
 
         ' Check if customer exists
         Dim deliveryAddress = BuildDeliveryAddress(deliverAddress)
@@ -28,7 +28,7 @@ Public Module ImportAdressen
             cmd.Parameters.AddWithValue("Adresse", deliveryAddress & "%")
             cmd.Parameters.AddWithValue("Ort", If(deliverAddress Is Nothing, "%", deliverAddress("city")))
 
-            Dim o = bravatra.vars.FirstRow(cmd)
+            Dim o = intrasell.vars.FirstRow(cmd)
             If o IsNot Nothing AndAlso IsNumeric(o) Then
                 idnr = CType(o, Integer)
                 taAdress.FillByIDNR(taAdressListe, idnr)
@@ -41,7 +41,7 @@ Public Module ImportAdressen
             Dim rBravatra As dsAdressen.ofadressenRow = dsAdressen.ofadressen.NewofadressenRow()
 
             If idnr = 0 Then
-                idnr = bravatra.vars.NextId("ofAdressen", "IDNR", "", True)
+                idnr = intrasell.vars.NextId("ofAdressen", "IDNR", "", True)
             End If
 
             rBravatra.Status = "Neu"
@@ -66,7 +66,7 @@ Public Module ImportAdressen
                 Try
                     If Not String.IsNullOrEmpty(city) AndAlso Not String.IsNullOrEmpty(plz) Then
                         ' Create missing PLZ
-                        Call BravaTra_DLL.BravaTraKunden.GetPLZCreateIfNeeded(43, city, plz)
+                        Call IntraSell_DLL.IntraSellKunden.GetPLZCreateIfNeeded(43, city, plz)
                     End If
                 Catch ex As Exception
                     Call ModuleLog.WriteLog($"Fehlerhafte PLZ {plz}: {ex.Message}")

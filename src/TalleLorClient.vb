@@ -1,7 +1,7 @@
 Imports System.IO
 Imports System.Net
 Imports System.Text
-Imports BravaTra_DLL
+Imports IntraSell_DLL
 Imports System.Collections.Specialized
 Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq

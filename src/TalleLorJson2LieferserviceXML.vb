@@ -1,9 +1,9 @@
 Imports System.Data.SqlClient
 Imports System.IO
 Imports System.Text
-Imports BravaTra_DLL
-Imports BravaTra_Net_Base.dsExterneDaten
-Imports BravaTra_Net_Base.ModuleGlobal
+Imports IntraSell_DLL
+Imports IntraSell_Net_Base.dsExterneDaten
+Imports IntraSell_Net_Base.ModuleGlobal
 Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq
 
