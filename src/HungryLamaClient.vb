@@ -73,6 +73,7 @@ Public Class HungryLamaClient
 
         result = result.Replace("@id", orderStatus.id)
         result = result.Replace("@status", orderStatus.status)
+        result = result.Replace("@key", orderStatus.key)
         result = result.Replace("@text", orderStatus.text)
         result = result.Replace("@changedDeliveryTime", orderStatus.changedDeliveryTime)
         Return result

@@ -1,0 +1,12 @@
+''' <summary>
+''' Statusmeldung an HungryLama; HungryLamaClient.BuildStatusMsg setzt die Felder in das JSON ein.
+''' </summary>
+Public Class HungryLamaOrderStatusMessage
+    Public Property id As String
+    Public Property key As String
+    Public Property status As String
+
+    Public Property changedDeliveryTime As String
+    Public Property text As String
+
+End Class
