@@ -59,19 +59,19 @@ Public Class ClassDeliveryHeroToLieferservice
 
 
       'Restaurantintern ID des Kunden
-      mglConfigXML = mglConfigXML.Replace("@restaurantid", obj("platformRestaurant")("id"))
+      mglConfigXML = mglConfigXML.Replace("@restaurantid", CStr(obj("platformRestaurant")("id")))
 
 
       mglConfigXML = mglConfigXML.Replace("@newcustomer", "true")
-      mglConfigXML = mglConfigXML.Replace("@source", obj("localInfo")("platform"))
-      mglConfigXML = mglConfigXML.Replace("@code", obj("code"))
+      mglConfigXML = mglConfigXML.Replace("@source", CStr(obj("localInfo")("platform")))
+      mglConfigXML = mglConfigXML.Replace("@code", CStr(obj("code")))
 
 
       If (obj("payment") IsNot Nothing) Then
 
-        mglConfigXML = mglConfigXML.Replace("@paymentreference", obj("payment")("remoteCode"))
+        mglConfigXML = mglConfigXML.Replace("@paymentreference", CStr(obj("payment")("remoteCode")))
 
-        mglConfigXML = mglConfigXML.Replace("@paymentmethod", obj("payment")("type"))
+        mglConfigXML = mglConfigXML.Replace("@paymentmethod", CStr(obj("payment")("type")))
 
         If obj("payment")("requiredMoneyChange") <> "" Then
           mglConfigXML = mglConfigXML.Replace("@paysexact", "false")
@@ -86,11 +86,11 @@ Public Class ClassDeliveryHeroToLieferservice
 
 
       mglConfigXML = mglConfigXML.Replace("@customerbusinessname", "-")
-      mglConfigXML = mglConfigXML.Replace("@customername", obj("customer")("lastName"))
-      mglConfigXML = mglConfigXML.Replace("@firstname", obj("customer")("firstName"))
-      mglConfigXML = mglConfigXML.Replace("@lastname", obj("customer")("lastName"))
-      mglConfigXML = mglConfigXML.Replace("@customertelephone", obj("customer")("mobilePhone"))
-      mglConfigXML = mglConfigXML.Replace("@email", obj("customer")("email"))
+      mglConfigXML = mglConfigXML.Replace("@customername", CStr(obj("customer")("lastName")))
+      mglConfigXML = mglConfigXML.Replace("@firstname", CStr(obj("customer")("firstName")))
+      mglConfigXML = mglConfigXML.Replace("@lastname", CStr(obj("customer")("lastName")))
+      mglConfigXML = mglConfigXML.Replace("@customertelephone", CStr(obj("customer")("mobilePhone")))
+      mglConfigXML = mglConfigXML.Replace("@email", CStr(obj("customer")("email")))
 
 
       Dim hatBestellAdresse As Boolean = True
@@ -105,14 +105,14 @@ Public Class ClassDeliveryHeroToLieferservice
 
       If hatBestellAdresse = True Then
         Dim adresse = obj("delivery")("address")
-        mglConfigXML = mglConfigXML.Replace("@street", adresse("street"))
-        mglConfigXML = mglConfigXML.Replace("@housenumber", adresse("number"))
-        mglConfigXML = mglConfigXML.Replace("@postcode", adresse("postcode"))
-        mglConfigXML = mglConfigXML.Replace("@deliveryarea", adresse("district")) 'Stadtbezirk?
-        mglConfigXML = mglConfigXML.Replace("@city", adresse("city"))
-        mglConfigXML = mglConfigXML.Replace("@entrance", adresse("entrance"))
-        mglConfigXML = mglConfigXML.Replace("@stock", adresse("floor"))
-        mglConfigXML = mglConfigXML.Replace("@door", adresse("flatNumber"))
+        mglConfigXML = mglConfigXML.Replace("@street", CStr(adresse("street")))
+        mglConfigXML = mglConfigXML.Replace("@housenumber", CStr(adresse("number")))
+        mglConfigXML = mglConfigXML.Replace("@postcode", CStr(adresse("postcode")))
+        mglConfigXML = mglConfigXML.Replace("@deliveryarea", CStr(adresse("district"))) 'Stadtbezirk?
+        mglConfigXML = mglConfigXML.Replace("@city", CStr(adresse("city")))
+        mglConfigXML = mglConfigXML.Replace("@entrance", CStr(adresse("entrance")))
+        mglConfigXML = mglConfigXML.Replace("@stock", CStr(adresse("floor")))
+        mglConfigXML = mglConfigXML.Replace("@door", CStr(adresse("flatNumber")))
         adresseZusatzinfo = adresse("deliveryInstructions")
       Else
         mglConfigXML = mglConfigXML.Replace("@street", "")
@@ -154,23 +154,23 @@ Public Class ClassDeliveryHeroToLieferservice
 
         Dim extrainfo As String = item("comment")
 
-        produktXML = produktXML.Replace("@product_productid", item("id"))
+        produktXML = produktXML.Replace("@product_productid", CStr(item("id")))
 
         If (IsNumeric(item("quantity"))) Then
-          produktXML = produktXML.Replace("@product_number", item("quantity"))
+          produktXML = produktXML.Replace("@product_number", CStr(item("quantity")))
         Else
           produktXML = produktXML.Replace("@product_number", "1")
         End If
 
 
         If extrainfo <> "" Then
-          produktXML = produktXML.Replace("@product_name", item("name") & " (" & extrainfo & ")")
+          produktXML = produktXML.Replace("@product_name", CStr(item("name")) & " (" & extrainfo & ")")
         Else
-          produktXML = produktXML.Replace("@product_name", item("name"))
+          produktXML = produktXML.Replace("@product_name", CStr(item("name")))
         End If
 
-        produktXML = produktXML.Replace("@product_price", item("unitPrice"))
-        produktXML = produktXML.Replace("@product_categoryname", item("categoryName"))
+        produktXML = produktXML.Replace("@product_price", CStr(item("unitPrice")))
+        produktXML = produktXML.Replace("@product_categoryname", CStr(item("categoryName")))
 
         Dim beilagenXML As String = ""
 
@@ -182,8 +182,8 @@ Public Class ClassDeliveryHeroToLieferservice
               & "    <name><![CDATA[@sidedish_name]]></name>" & vbCrLf _
               & "    <price>@sidedish_price</price>" & vbCrLf _
               & "  </sidedish>"
-            beilagenProduktXML = beilagenProduktXML.Replace("@sidedish_name", extraitem("name"))
-            beilagenProduktXML = beilagenProduktXML.Replace("@sidedish_price", extraitem("price"))
+            beilagenProduktXML = beilagenProduktXML.Replace("@sidedish_name", CStr(extraitem("name")))
+            beilagenProduktXML = beilagenProduktXML.Replace("@sidedish_price", CStr(extraitem("price")))
             beilagenXML = beilagenXML + beilagenProduktXML
           Next
 
@@ -199,8 +199,8 @@ Public Class ClassDeliveryHeroToLieferservice
               & "    <name><![CDATA[@sidedish_name]]></name>" & vbCrLf _
               & "    <price>@sidedish_price</price>" & vbCrLf _
               & "  </sidedish>"
-            beilagenProduktXML = beilagenProduktXML.Replace("@sidedish_name", extraitem("name"))
-            beilagenProduktXML = beilagenProduktXML.Replace("@sidedish_price", extraitem("price"))
+            beilagenProduktXML = beilagenProduktXML.Replace("@sidedish_name", CStr(extraitem("name")))
+            beilagenProduktXML = beilagenProduktXML.Replace("@sidedish_price", CStr(extraitem("price")))
             beilagenXML = beilagenXML + beilagenProduktXML
           Next
         End If
@@ -234,7 +234,7 @@ Public Class ClassDeliveryHeroToLieferservice
             rabattProduktXML = rabattProduktXML.Replace("@product_productid", rabattBez)
             rabattProduktXML = rabattProduktXML.Replace("@product_number", 1)
             rabattProduktXML = rabattProduktXML.Replace("@product_name", rabattBez)
-            rabattProduktXML = rabattProduktXML.Replace("@product_price", "-" & rabatt("amount"))
+            rabattProduktXML = rabattProduktXML.Replace("@product_price", "-" & CStr(rabatt("amount")))
             rabattProduktXML = rabattProduktXML.Replace("@product_categoryname", Systems.mjam.ToString())
             produkteXML = produkteXML + rabattProduktXML
           End If
@@ -245,7 +245,7 @@ Public Class ClassDeliveryHeroToLieferservice
 
       mglConfigXML = mglConfigXML.Replace("@products", produkteXML)
 
-      mglConfigXML = mglConfigXML.Replace("@subtotal", obj("price")("subTotal"))
+      mglConfigXML = mglConfigXML.Replace("@subtotal", CStr(obj("price")("subTotal")))
 
       Dim lieferkostenItems = obj("price")("deliveryFees")
 
@@ -258,7 +258,7 @@ Public Class ClassDeliveryHeroToLieferservice
 
       mglConfigXML = mglConfigXML.Replace("@deliverycosts", lieferkosten)
 
-      mglConfigXML = mglConfigXML.Replace("@total", obj("price")("grandTotal"))
+      mglConfigXML = mglConfigXML.Replace("@total", CStr(obj("price")("grandTotal")))
 
       If obj("delivery") IsNot Nothing Then
         Dim expectedDeliveryTime = TimestampToDate(obj("delivery")("expectedDeliveryTime"))

@@ -344,7 +344,7 @@ Public Class ImportVorgang
         End If
         'import discounts
         If Not FunctionsDB.IsNull(tDiscount) Then
-            For Each dRow As DataRow In tDiscount.Rows
+            For Each discountRow As DataRow In tDiscount.Rows
                 ' einfügen in die detailtabelle
                 Dim artRow As dsVorgang._buchvorgang_artikelRow = dsV._buchvorgang_artikel.NewRow
                 artRow.ID = pos
@@ -352,14 +352,14 @@ Public Class ImportVorgang
                 artRow.Typ = row.Typ
                 artRow.Stk = 1
                 Dim Name As String = "Rabatt "
-                If dRow("discountname").ToString.Length > 0 Then
-                    Name &= " " & TextUtils.StripUnicodeCharactersFromString(dRow("discountname").ToString)
+                If discountRow("discountname").ToString.Length > 0 Then
+                    Name &= " " & TextUtils.StripUnicodeCharactersFromString(discountRow("discountname").ToString)
                 End If
                 Dim Kategorie As String = "Rabatt"
                 ' The discount is stored as a negative amount with no VAT. Example: discountprice
                 ' 2.50 gives -2.50 net and gross.
-                Dim Preis_netto As Decimal = -1 * GetDecimal(dRow, "discountprice", 0)
-                Dim Preis_Brutto As Decimal = -1 * GetDecimal(dRow, "discountprice", 0)
+                Dim Preis_netto As Decimal = -1 * GetDecimal(discountRow, "discountprice", 0)
+                Dim Preis_Brutto As Decimal = -1 * GetDecimal(discountRow, "discountprice", 0)
                 Dim mwst As Decimal = 0
                 Dim MWSTsatz As Integer = 0
                 row.Summe = row.Summe + Preis_netto

@@ -272,9 +272,9 @@ Public Class DeinRestaurantJson2LieferserviceXML
 
             End Try
 
-            If Not System.IO.File.Exists(fileName) Then
+            If Not Global.System.IO.File.Exists(fileName) Then
                 ModuleLog.WriteLog("Lieferservice POSAPI Create File " & fileName)
-                System.IO.File.WriteAllText(fileName, template)
+                Global.System.IO.File.WriteAllText(fileName, template)
             Else
                 ModuleLog.WriteLog("File exists " & fileName)
             End If

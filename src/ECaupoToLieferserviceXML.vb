@@ -43,10 +43,10 @@ Public Class ECaupoToLieferserviceXML
                     ' A missing "AddInfo", "Payment" or "Customer" object throws here or below,
                     ' and the outer Catch then ends the whole input file, so the remaining orders
                     ' are not converted.
-                    template = template.Replace("@source", oeArray("AddInfo")("Frontend"))
-                    template = template.Replace("@code", oeArray("OrderID"))
-                    template = template.Replace("@paymentreference", oeArray("Payment")("PaymentTypeTxt"))
-                    template = template.Replace("@paymentmethod", oeArray("Payment")("PaymentTypeTxt")) 'Brauchen wir die snetrale Zahlungsmethode?     <paymentmethod>oderCard</paymentmethod>
+                    template = template.Replace("@source", CStr(oeArray("AddInfo")("Frontend")))
+                    template = template.Replace("@code", CStr(oeArray("OrderID")))
+                    template = template.Replace("@paymentreference", CStr(oeArray("Payment")("PaymentTypeTxt")))
+                    template = template.Replace("@paymentmethod", CStr(oeArray("Payment")("PaymentTypeTxt"))) 'Brauchen wir die snetrale Zahlungsmethode?     <paymentmethod>oderCard</paymentmethod>
                     template = template.Replace("@paysexact", "false")
                     template = template.Replace("@alternativeamount", "0")
                     ' Only the exact, case-sensitive text "Cash" counts as not electronically
@@ -54,21 +54,21 @@ Public Class ECaupoToLieferserviceXML
                     Dim payed As Boolean = If(oeArray("Payment")("PaymentTypeTxt") = "Cash", False, True)
                     ' The Boolean is written as "True" or "False".
                     template = template.Replace("@electronicallypaid", payed)
-                    template = template.Replace("@customerbusinessname", oeArray("Customer")("Company"))
+                    template = template.Replace("@customerbusinessname", CStr(oeArray("Customer")("Company")))
 
-                    template = template.Replace("@customername", oeArray("Customer")("LastName"))
-                    template = template.Replace("@firstname", oeArray("Customer")("FirstName"))
-                    template = template.Replace("@lastname", oeArray("Customer")("LastName"))
-                    template = template.Replace("@customertelephone", oeArray("Customer")("PhoneNo"))
-                    template = template.Replace("@street", oeArray("Customer")("Street"))
-                    template = template.Replace("@housenumber", oeArray("Customer")("LocationInfo")) '<housenumber>12</housenumber>
-                    template = template.Replace("@postcode", oeArray("Customer")("Zip"))
-                    template = template.Replace("@deliveryarea", oeArray("Customer")("name"))
-                    template = template.Replace("@city", oeArray("Customer")("City"))
+                    template = template.Replace("@customername", CStr(oeArray("Customer")("LastName")))
+                    template = template.Replace("@firstname", CStr(oeArray("Customer")("FirstName")))
+                    template = template.Replace("@lastname", CStr(oeArray("Customer")("LastName")))
+                    template = template.Replace("@customertelephone", CStr(oeArray("Customer")("PhoneNo")))
+                    template = template.Replace("@street", CStr(oeArray("Customer")("Street")))
+                    template = template.Replace("@housenumber", CStr(oeArray("Customer")("LocationInfo"))) '<housenumber>12</housenumber>
+                    template = template.Replace("@postcode", CStr(oeArray("Customer")("Zip")))
+                    template = template.Replace("@deliveryarea", CStr(oeArray("Customer")("name")))
+                    template = template.Replace("@city", CStr(oeArray("Customer")("City")))
                     template = template.Replace("@entrance", "") ' <entrance>d</entrance>
                     template = template.Replace("@stock", "") ' <stock>d</stock>
                     template = template.Replace("@door", "") '<door>d</door>
-                    template = template.Replace("@email", oeArray("Customer")("EMail"))
+                    template = template.Replace("@email", CStr(oeArray("Customer")("EMail")))
 
                     Dim deliverType As String = ""
                     Try
@@ -77,7 +77,7 @@ Public Class ECaupoToLieferserviceXML
 
                     End Try
 
-                    template = template.Replace("@customerremarks", oeArray("AddInfo")("Comment"))
+                    template = template.Replace("@customerremarks", CStr(oeArray("AddInfo")("Comment")))
 
 
                     Dim products As String = ""
@@ -102,21 +102,21 @@ Public Class ECaupoToLieferserviceXML
 "
 
                         'Produkt
-                        productNode = productNode.Replace("@product_productid", arti("ArticleNo"))
-                        productNode = productNode.Replace("@product_number", arti("Count"))
+                        productNode = productNode.Replace("@product_productid", CStr(arti("ArticleNo")))
+                        productNode = productNode.Replace("@product_number", CStr(arti("Count")))
                         Dim productName As String = arti("ArticleName")
                         If arti("ArticleSize") <> "" Then
-                            productName = productName & " " & arti("ArticleSize")
+                            productName = productName & " " & CStr(arti("ArticleSize"))
                         End If
                         ' Size and comment are appended to the name, e.g. "Margherita" with size
                         ' "30cm" and comment "ohne Oliven" gives "Margherita 30cm (ohne Oliven)".
                         If arti("Comment") IsNot Nothing Then
                             If arti("Comment") <> "" Then
-                                productName = productName & " (" & arti("Comment") & ")"
+                                productName = productName & " (" & CStr(arti("Comment")) & ")"
                             End If
                         End If
                         productNode = productNode.Replace("@product_name", productName)
-                        productNode = productNode.Replace("@product_price", arti("Price"))
+                        productNode = productNode.Replace("@product_price", CStr(arti("Price")))
                         productNode = productNode.Replace("@product_categoryname", categoryName)
 
 
@@ -133,7 +133,7 @@ Public Class ECaupoToLieferserviceXML
                                 ' Without "ArticleNo" the "@sidedish_id" placeholder stays in the
                                 ' output as literal text.
                                 If sidedish.Item("ArticleNo") IsNot Nothing Then
-                                    sidedishNode = sidedishNode.Replace("@sidedish_id", sidedish.Item("ArticleNo"))
+                                    sidedishNode = sidedishNode.Replace("@sidedish_id", CStr(sidedish.Item("ArticleNo")))
                                 End If
 
                                 ' productName is reused for the side dish; the product node
@@ -142,11 +142,11 @@ Public Class ECaupoToLieferserviceXML
                                 productName = sidedish.Item("ArticleName")
                                 If sidedish.Item("Comment") IsNot Nothing Then
                                     If sidedish.Item("Comment") <> "" Then
-                                        productName = productName & " (" & sidedish.Item("Comment") & ")"
+                                        productName = productName & " (" & CStr(sidedish.Item("Comment")) & ")"
                                     End If
                                 End If
                                 sidedishNode = sidedishNode.Replace("@sidedish_name", productName)
-                                sidedishNode = sidedishNode.Replace("@sidedish_price", sidedish.Item("Price"))
+                                sidedishNode = sidedishNode.Replace("@sidedish_price", CStr(sidedish.Item("Price")))
                                 alleSidedishes = alleSidedishes & sidedishNode
                             Next
                         End If
@@ -157,9 +157,9 @@ Public Class ECaupoToLieferserviceXML
                     Next
                     template = template.Replace("@products", products)
                     ' Subtotal and total are both taken from Payment.Total.
-                    template = template.Replace("@subtotal", oeArray("Payment")("Total"))
-                    template = template.Replace("@deliverycosts", oeArray("Payment")("DeliveryTotal"))
-                    template = template.Replace("@total", oeArray("Payment")("Total"))
+                    template = template.Replace("@subtotal", CStr(oeArray("Payment")("Total")))
+                    template = template.Replace("@deliverycosts", CStr(oeArray("Payment")("DeliveryTotal")))
+                    template = template.Replace("@total", CStr(oeArray("Payment")("Total")))
                     template = template.Replace("@serviceFee", "") '<servicefee unit="€">3</servicefee>
 
                     Dim dtOrderDate As DateTime = Date.Now
@@ -170,7 +170,7 @@ Public Class ECaupoToLieferserviceXML
                     End Try
                     template = template.Replace("@orderdate", dtOrderDate.ToString())
                     Try
-                        template = template.Replace("@deliverytime", oeArray("AddInfo")("DeliveryDate"))
+                        template = template.Replace("@deliverytime", CStr(oeArray("AddInfo")("DeliveryDate")))
                     Catch ex As Exception
                         WriteLog("Cannot set deliverytime" & ex.Message)
                     End Try

@@ -23,7 +23,6 @@ Partial Class FormStart
     Private Sub InitializeComponent()
         Me.components = New System.ComponentModel.Container()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(FormStart))
-        Me.txtLog = New System.Windows.Forms.TextBox()
         Me.TabControlPlugins = New System.Windows.Forms.TabControl()
         Me.TabPageLieferservicePOSAPI = New System.Windows.Forms.TabPage()
         Me.UcLieferservice_POSAPI1 = New ZalmeDor.ucLieferservice_POSAPI()
@@ -49,7 +48,6 @@ Partial Class FormStart
         Me.TextBoxIntraSell = New System.Windows.Forms.TextBox()
         Me.Label2 = New System.Windows.Forms.Label()
         Me.UcSchnittstellenÜbersicht1 = New ZalmeDor.UcSchnittstellenÜbersicht()
-        Me.TabPageLog = New System.Windows.Forms.TabPage()
         Me.ImageList1 = New System.Windows.Forms.ImageList(Me.components)
         Me.ButtonBeenden = New System.Windows.Forms.Button()
         Me.TimerRefresh = New System.Windows.Forms.Timer(Me.components)
@@ -69,7 +67,6 @@ Partial Class FormStart
         Me.TabPageAPro.SuspendLayout()
         Me.TabPageSettings.SuspendLayout()
         Me.TableLayoutPanel1.SuspendLayout()
-        Me.TabPageLog.SuspendLayout()
         Me.TabPageTalleLor.SuspendLayout()
         Me.SuspendLayout()
         '
@@ -77,16 +74,6 @@ Partial Class FormStart
         '
         Me.ButtonSchliessen.Location = New System.Drawing.Point(935, 659)
         '
-        'txtLog
-        '
-        Me.txtLog.Dock = System.Windows.Forms.DockStyle.Fill
-        Me.txtLog.Location = New System.Drawing.Point(3, 3)
-        Me.txtLog.Margin = New System.Windows.Forms.Padding(4, 5, 4, 5)
-        Me.txtLog.Multiline = True
-        Me.txtLog.Name = "txtLog"
-        Me.txtLog.ScrollBars = System.Windows.Forms.ScrollBars.Vertical
-        Me.txtLog.Size = New System.Drawing.Size(1250, 648)
-        Me.txtLog.TabIndex = 9
         '
         'TabControlPlugins
         '
@@ -101,7 +88,6 @@ Partial Class FormStart
         Me.TabControlPlugins.Controls.Add(Me.TabPageAPro)
         Me.TabControlPlugins.Controls.Add(Me.TabPageTalleLor)
         Me.TabControlPlugins.Controls.Add(Me.TabPageSettings)
-        Me.TabControlPlugins.Controls.Add(Me.TabPageLog)
         Me.TabControlPlugins.Dock = System.Windows.Forms.DockStyle.Fill
         Me.TabControlPlugins.ImageList = Me.ImageList1
         Me.TabControlPlugins.ItemSize = New System.Drawing.Size(200, 60)
@@ -391,16 +377,6 @@ Partial Class FormStart
         Me.UcSchnittstellenÜbersicht1.Size = New System.Drawing.Size(1037, 446)
         Me.UcSchnittstellenÜbersicht1.TabIndex = 6
         '
-        'TabPageLog
-        '
-        Me.TabPageLog.Controls.Add(Me.txtLog)
-        Me.TabPageLog.Location = New System.Drawing.Point(4, 64)
-        Me.TabPageLog.Name = "TabPageLog"
-        Me.TabPageLog.Padding = New System.Windows.Forms.Padding(3)
-        Me.TabPageLog.Size = New System.Drawing.Size(1256, 654)
-        Me.TabPageLog.TabIndex = 4
-        Me.TabPageLog.Text = "Log"
-        Me.TabPageLog.UseVisualStyleBackColor = True
         '
         'ImageList1
         '
@@ -505,13 +481,9 @@ Partial Class FormStart
         Me.TabPageSettings.ResumeLayout(False)
         Me.TableLayoutPanel1.ResumeLayout(False)
         Me.TableLayoutPanel1.PerformLayout()
-        Me.TabPageLog.ResumeLayout(False)
-        Me.TabPageLog.PerformLayout()
         Me.TabPageTalleLor.ResumeLayout(False)
         Me.ResumeLayout(False)
         Me.PerformLayout()
 
     End Sub
-    Friend WithEvents txtLog As System.Windows.Forms.TextBox
-    Friend WithEvents TabPageLog As System.Windows.Forms.TabPage
 End Class

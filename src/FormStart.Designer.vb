@@ -30,6 +30,8 @@ Partial Class FormStart
         Me.LabelLastUIUpdate = New System.Windows.Forms.Label()
         Me.TimerFileImport = New System.Windows.Forms.Timer(Me.components)
         Me.TabPageSettings = New System.Windows.Forms.TabPage()
+        Me.txtLog = New System.Windows.Forms.TextBox()
+        Me.TabPageLog = New System.Windows.Forms.TabPage()
         Me.TableLayoutPanel1 = New System.Windows.Forms.TableLayoutPanel()
         Me.Button1 = New System.Windows.Forms.Button()
         Me.TextBoxIntraSell = New System.Windows.Forms.TextBox()
@@ -61,6 +63,7 @@ Partial Class FormStart
         Me.UcLieferservice_POSAPI1 = New ZalmeDor.ucLieferservice_POSAPI()
         Me.TabControlPlugins = New System.Windows.Forms.TabControl()
         Me.TabPageSettings.SuspendLayout()
+        Me.TabPageLog.SuspendLayout()
         Me.TableLayoutPanel1.SuspendLayout()
         Me.TabPageDeinRestaurant.SuspendLayout()
         Me.TabPageTalleLor.SuspendLayout()
@@ -134,6 +137,28 @@ Partial Class FormStart
         '
         Me.TimerFileImport.Enabled = True
         Me.TimerFileImport.Interval = 30000
+        '
+        'txtLog
+        '
+        Me.txtLog.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.txtLog.Location = New System.Drawing.Point(3, 3)
+        Me.txtLog.Margin = New System.Windows.Forms.Padding(4, 5, 4, 5)
+        Me.txtLog.Multiline = True
+        Me.txtLog.Name = "txtLog"
+        Me.txtLog.ScrollBars = System.Windows.Forms.ScrollBars.Vertical
+        Me.txtLog.Size = New System.Drawing.Size(1250, 648)
+        Me.txtLog.TabIndex = 9
+        '
+        'TabPageLog
+        '
+        Me.TabPageLog.Controls.Add(Me.txtLog)
+        Me.TabPageLog.Location = New System.Drawing.Point(4, 64)
+        Me.TabPageLog.Name = "TabPageLog"
+        Me.TabPageLog.Padding = New System.Windows.Forms.Padding(3)
+        Me.TabPageLog.Size = New System.Drawing.Size(1256, 654)
+        Me.TabPageLog.TabIndex = 4
+        Me.TabPageLog.Text = "Log"
+        Me.TabPageLog.UseVisualStyleBackColor = True
         '
         'TabPageSettings
         '
@@ -494,6 +519,7 @@ Partial Class FormStart
         Me.TabControlPlugins.Controls.Add(Me.TabPageTalleLor)
         Me.TabControlPlugins.Controls.Add(Me.TabPageDeinRestaurant)
         Me.TabControlPlugins.Controls.Add(Me.TabPageSettings)
+        Me.TabControlPlugins.Controls.Add(Me.TabPageLog)
         Me.TabControlPlugins.Dock = System.Windows.Forms.DockStyle.Fill
         Me.TabControlPlugins.ImageList = Me.ImageList1
         Me.TabControlPlugins.ItemSize = New System.Drawing.Size(200, 60)
@@ -523,6 +549,8 @@ Partial Class FormStart
         Me.Controls.SetChildIndex(Me.ButtonBeenden, 0)
         Me.Controls.SetChildIndex(Me.ButtonSchliessen, 0)
         Me.TabPageSettings.ResumeLayout(False)
+        Me.TabPageLog.ResumeLayout(False)
+        Me.TabPageLog.PerformLayout()
         Me.TableLayoutPanel1.ResumeLayout(False)
         Me.TableLayoutPanel1.PerformLayout()
         Me.TabPageDeinRestaurant.ResumeLayout(False)
@@ -548,6 +576,8 @@ Partial Class FormStart
     Friend WithEvents ButtonBeenden As Button
     Friend WithEvents TimerFileImport As Timer
     Friend WithEvents TabPageSettings As TabPage
+    Friend WithEvents txtLog As System.Windows.Forms.TextBox
+    Friend WithEvents TabPageLog As System.Windows.Forms.TabPage
     Friend WithEvents TableLayoutPanel1 As TableLayoutPanel
     Friend WithEvents Button1 As Button
     Friend WithEvents TextBoxIntraSell As TextBox

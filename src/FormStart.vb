@@ -29,9 +29,33 @@ Public Class FormStart
         Return settings.Read("intrasell_daten_2_ConnectionString")
     End Function
 
+    Public Sub PushLog(logline As String)
+        Try
+            ' Runs on the text box's UI thread, so log lines can be pushed from other threads.
+            ' Failures, such as a call before the window handle exists, are swallowed and that
+            ' line is dropped.
+            txtLog.Invoke(
+                    Sub()
+                        If txtLog.Text.Length > 10000 Then
+                            ' Keeps the log near 10000 characters: with 12000 characters and a
+                            ' 200-character line, the last 9800 are kept, and after the append the
+                            ' box holds 10000.
+                            txtLog.Text = Strings.Right(txtLog.Text, 10000 - logline.Length)
+                        End If
+
+                        txtLog.AppendText(logline)
+                    End Sub)
+        Catch ex As Exception
+
+        End Try
+    End Sub
+
     Private Sub FormStart_Load(sender As Object, e As EventArgs) Handles Me.Load
         Try
             ModuleLog.Init("zalmedor.log")
+            ' The handler is attached before the first Log call, so start-up lines also reach
+            ' txtLog.
+            AddHandler LogEvent, AddressOf PushLog
 
             ModuleLog.WriteLog("FormStart_Load")
 

@@ -16,6 +16,25 @@ Namespace IntraSell_Net_Base
             Controls.Add(ParentBindingNavigator)
         End Sub
 
+        ''' <summary>
+        ''' Mono leaves a tab control's newly selected page hidden when the selected page is removed;
+        ''' selecting it again shows it.
+        ''' </summary>
+        Protected Overrides Sub OnLoad(e As EventArgs)
+            For Each tc In TabControls(Me)
+                AddHandler tc.ControlRemoved, Sub() BeginInvoke(Sub()
+                                                                     Dim i = Math.Min(Math.Max(tc.SelectedIndex, 0), tc.TabCount - 1)
+                                                                     tc.SelectedIndex = -1
+                                                                     tc.SelectedIndex = i
+                                                                 End Sub)
+            Next
+            MyBase.OnLoad(e)
+        End Sub
+
+        Private Shared Function TabControls(c As Control) As IEnumerable(Of TabControl)
+            Return c.Controls.OfType(Of TabControl).Concat(c.Controls.Cast(Of Control).SelectMany(Function(x) TabControls(x)))
+        End Function
+
         ''' <summary>Sets the connection the window works on.</summary>
         Public Sub SebradaVikion(connectionString As String)
             Me.ConnectionString = connectionString
