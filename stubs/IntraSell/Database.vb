@@ -203,16 +203,16 @@ Namespace IntraSell_DLL
     End Class
 
     Public Class ClassDBUpgrade
-        ''' <summary>Runs the SQL files of the program's sql folder, in name order, on the IntraSell database.</summary>
+        ''' <summary>Runs the upgrade scripts that ship inside this library (sql/*.sql), in name order, on the IntraSell database.</summary>
         Public Shared Sub ProcessAllSQLFilesStatic()
-            Dim folder = ModuleCommons.appPath & "sql"
-            If Not Directory.Exists(folder) Then Exit Sub
+            Dim asm = GetType(ClassDBUpgrade).Assembly
             Using conn As New MySqlConnection(GetConnString())
                 conn.Open()
-                For Each f In Directory.GetFiles(folder, "*.sql").OrderBy(Function(x) x)
-                    ModuleLog.WriteLog("SQL " & Path.GetFileName(f))
-                    Dim script As New MySqlScript(conn, File.ReadAllText(f))
-                    script.Execute()
+                For Each name In asm.GetManifestResourceNames().Where(Function(n) n.EndsWith(".sql")).OrderBy(Function(n) n)
+                    ModuleLog.WriteLog("SQL " & name)
+                    Using reader As New StreamReader(asm.GetManifestResourceStream(name))
+                        Call New MySqlScript(conn, reader.ReadToEnd()).Execute()
+                    End Using
                 Next
             End Using
         End Sub
