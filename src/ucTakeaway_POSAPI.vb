@@ -47,6 +47,8 @@ Public Class ucTakeaway_POSAPI
             ' stored connection settings.
             UcMqttSubscriber1.Konfiguriere("zalmedor", takeawaySettings.username, $"{takeawaySettings.username}/takeaway/neworder")
             UcMqttSubscriber1.Connect()
+            ' Lade runs again on every save and Aktiv click; one handler, one download per message.
+            RemoveHandler UcMqttSubscriber1.NewCommandDetected, AddressOf NewCommandDetected
             AddHandler UcMqttSubscriber1.NewCommandDetected, AddressOf NewCommandDetected
             Login()
         Catch ex As Exception

@@ -8,7 +8,8 @@ Module Program
 
     Private ReadOnly Routes As New List(Of Func(Of HttpListenerContext, String, Boolean)) From {
         AddressOf ServiceSms.Route,
-        AddressOf PosApi.Route
+        AddressOf PosApi.Route,
+        AddressOf Takeaway.Route
     }
 
     Sub Main()
