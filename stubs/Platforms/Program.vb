@@ -9,7 +9,8 @@ Module Program
     Private ReadOnly Routes As New List(Of Func(Of HttpListenerContext, String, Boolean)) From {
         AddressOf ServiceSms.Route,
         AddressOf PosApi.Route,
-        AddressOf Takeaway.Route
+        AddressOf Takeaway.Route,
+        AddressOf DeliveryHero.Route
     }
 
     Sub Main()
