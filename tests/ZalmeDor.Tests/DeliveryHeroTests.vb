@@ -15,6 +15,7 @@ Public Class DeliveryHeroTests
     Public Sub Dispose() Implements IDisposable.Dispose
         Settings.Write("DeliveryHero_POSPLUGIN_aktiv", False)
         Settings.Write("DeliveryHero_POSPLUGIN_sandbox", False)
+        ClosePopUps()
     End Sub
 
     ''' <summary>An active plugin on the stand-in for remote id dh-&lt;run&gt;; returns its in folder (ending in "\").</summary>

@@ -113,6 +113,16 @@ Public Class PosApiTests
         For Each nr In {"", "2", "3"}
             Settings.Write("bradavik_POSAPI_aktiv" & nr, False)
         Next
+        ClosePopUps()
+    End Sub
+
+    ''' <summary>Closes the order pop-ups the bookings opened (StartProgram leaves them, as they are not in the taskbar).</summary>
+    Friend Shared Sub ClosePopUps()
+        Ui(Sub()
+               For Each p In Application.OpenForms.OfType(Of PopUp).ToList()
+                   p.Dispose()
+               Next
+           End Sub)
     End Sub
 
     <Fact>

@@ -20,6 +20,7 @@ Public Class TakeawayTests
         For Each nr In {"", "2", "3", "4"}
             Settings.Write("takeaway_POSAPI_aktiv" & nr, False)
         Next
+        ClosePopUps()
     End Sub
 
     Private Function RemoteId(nr As String) As String
