@@ -98,10 +98,10 @@ Public Class IntraSellCommandListener
             If instanzNr Is Nothing Then Return String.Empty
 
             Dim instanzNrString = instanzNr.ToString()
-            ' The stored instance number ("2", "3", "4") is passed on, so the handler sends with
-            ' that instance's settings. A missing property or a read error become an empty
-            ' string, which handlers receive like their optional default.
-            Return instanzNrString
+            ' Only the stored value "2" is passed on to the handlers. Any other value, a
+            ' missing property or a read error all become an empty string, which handlers
+            ' receive like their optional default.
+            Return If(instanzNrString = "2", instanzNrString, String.Empty)
 
         Catch ex As Exception
             ModuleLog.WriteLog($"GetInstanzNr error: {ex.Message}")

@@ -241,24 +241,27 @@ Public Class PosApiTests
     End Sub
 
     <Fact>
-    Public Sub OrdersOfInstance3AreTaggedAndAnsweredWithItsSettingsTheFirstInstanceIsNotTagged()
-        Dim in1 = Configure("")
+    Public Sub OrdersOfInstances2And3AreTaggedOnlyInstance2IsAnsweredWithItsOwnSettings()
+        Configure("")
+        Dim in2 = Configure("2")
         Dim in3 = Configure("3")
-        Dim first = PutOrder("", "0" & RunId & "3", False)
+        Dim second = PutOrder("2", "2" & RunId & "1", False)
         Dim third = PutOrder("3", "3" & RunId & "1", False)
         Dim form = StartProgram()
-        PollAndBook(form, form.UcLieferservice_POSAPI1.TimerOnlineCheck, in1, 1)
+        PollAndBook(form, form.UcLieferservice_POSAPI2.TimerOnlineCheck, in2, 1)
         PollAndBook(form, form.UcLieferservice_POSAPI3.TimerOnlineCheck, in3, 1)
-        Dim n1 = Nummer("bradavikposapi:orderid:" & first)
+        Dim n2 = Nummer("bradavikposapi:orderid:" & second)
         Dim n3 = Nummer("bradavikposapi:orderid:" & third)
         Dim since = Received("posapi").Length
 
+        Command(New IntraSellVorgangStatusCommand With {.Typ = "AU", .Nummer = n2, .Status = "ZUGESTELLT", .command = IntraSellCommands.Status})
         Command(New IntraSellVorgangStatusCommand With {.Typ = "AU", .Nummer = n3, .Status = "ZUGESTELLT", .command = IntraSellCommands.Status})
 
-        Assert.Null(Eigenschaft(n1, "ZalmeDor:InstanzNr"))
         Assert.Equal("3", Eigenschaft(n3, "ZalmeDor:InstanzNr"))
-        Assert.Contains($"Authorization: Basic {Convert.ToBase64String(Text.Encoding.ASCII.GetBytes(Restaurant("3") & ":pw3"))}{vbLf}Host: pull-posapi.takeaway.com{vbLf}Apikey: key3{vbLf}{{""id"":""3{RunId}1"", ""status"":""delivered""",
-                        ReceivedSince("posapi", since))
+        Dim sent = ReceivedSince("posapi", since)
+        For Each expected In {("2", second), ("", third)}
+            Assert.Contains($"Authorization: Basic {Convert.ToBase64String(Text.Encoding.ASCII.GetBytes(Restaurant(expected.Item1) & ":pw" & expected.Item1))}{vbLf}Host: pull-posapi.takeaway.com{vbLf}Apikey: key{expected.Item1}{vbLf}{{""id"":""{expected.Item2.Split("_"c)(0)}"", ""status"":""delivered""", sent)
+        Next
     End Sub
 
     <Fact>

@@ -159,11 +159,11 @@ Public Class TakeawayTests
     End Sub
 
     <Fact>
-    Public Sub StatusAndInfoOfAnInstance4OrderGoToTheRelayWithItsIdsAndTheReplyIsStored()
-        Dim folderIn = Configure("4")
-        Dim name = PutOrder("4", "d" & RunId)
+    Public Sub StatusAndInfoOfAnInstance2OrderGoToTheRelayWithItsIdsAndTheReplyIsStored()
+        Dim folderIn = Configure("2")
+        Dim name = PutOrder("2", "d" & RunId)
         Dim form = StartProgram()
-        Click(Plugin(form, "4").ButtonTestDownload)
+        Click(Plugin(form, "2").ButtonTestDownload)
         Assert.True(WaitFor(Function() Xmls(folderIn, "in") = 1))
         Ui(Sub() form.FileImportChecks())
         Dim n = Nummer("takeawayposapi:orderid:" & name)
@@ -173,10 +173,10 @@ Public Class TakeawayTests
         Command(New IntraSellVorgangInfoCommand With {.Typ = "AU", .Nummer = n, .Info = "Fahrer unterwegs"})
 
         Dim sent = ReceivedSince("takeaway", since)
-        Dim url = $"POST /DeliveryHeroPOSPlugin/takeaway/postOrderStatus/{RemoteId("4")}/restaurant/74{RunId}/apiKey/tk4"
+        Dim url = $"POST /DeliveryHeroPOSPlugin/takeaway/postOrderStatus/{RemoteId("2")}/restaurant/72{RunId}/apiKey/tk2"
         Assert.Contains($"{url}{vbLf}Authorization: {vbLf}{{""id"":""d{RunId}"", ""status"":""confirmed"", ""key"":""Kd{RunId}"", ""text"":""Order Status abgeschlossen"", ""changedDeliveryTime"":""""}}", sent)
         Assert.Matches($"{url}\nAuthorization: \n{{""id"":""d{RunId}"", ""status"":""confirmed"", ""key"":""Kd{RunId}"", ""text"":""Zustellung Fahrer unterwegs"", ""changedDeliveryTime"":""\d{{4}}-\d\d-\d\dT\d\d:\d\d:\d\d\+00:00""}}", sent)
-        Assert.Equal("4", Eigenschaft(n, "ZalmeDor:InstanzNr"))
+        Assert.Equal("2", Eigenschaft(n, "ZalmeDor:InstanzNr"))
         Assert.Equal("Takeaway POSAPI SetOrderStatus OK", Eigenschaft(n, "Send order status takeawayposapi"))
         Assert.Equal("Takeaway POSAPI SetOrderStatus OK", Eigenschaft(n, "Send order info takeawayposapi"))
     End Sub
