@@ -1,9 +1,10 @@
 ' Stand-in for the maker's command classes and ModuleGlobal (IntraSell_DLL, IntraSell_Net_Base), which
 ' can't be had. IntraSell sends its commands as JSON (Serialize) on the MQTT topic
-' intrasell/commands of the broker set by the settings mqtt_host and mqtt_port; they are raised as
-' CommandRequestEvent, as RequestCommandDirekt raises the commands of this program.
+' intrasell/<database>/commands of the broker set by the settings mqtt_host and mqtt_port; they are
+' raised as CommandRequestEvent, as RequestCommandDirekt raises the commands of this program.
 Imports IntraSell_DLL
 Imports IntraSell_MQTT
+Imports MySql.Data.MySqlClient
 Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Converters
 Imports Newtonsoft.Json.Linq
@@ -54,7 +55,6 @@ Namespace IntraSell_Net_Base
     Public Delegate Sub CommandRequestEventHandler(cmd As IntraSellCommand)
 
     Public Module ModuleGlobal
-        Public Const CommandTopic As String = "intrasell/commands"
         Private handlers As CommandRequestEventHandler
         Private subscription As MqttSubscription
 
@@ -63,7 +63,7 @@ Namespace IntraSell_Net_Base
             AddHandler(value As CommandRequestEventHandler)
                 handlers = [Delegate].Combine(handlers, value)
                 If subscription Is Nothing Then
-                    subscription = New MqttSubscription(CommandTopic, AddressOf CommandReceived)
+                    subscription = New MqttSubscription(CommandTopic(), AddressOf CommandReceived)
                     subscription.Start()
                 End If
             End AddHandler
@@ -74,6 +74,11 @@ Namespace IntraSell_Net_Base
                 If handlers IsNot Nothing Then handlers.Invoke(cmd)
             End RaiseEvent
         End Event
+
+        ''' <summary>The topic of the IntraSell database the program works on.</summary>
+        Public Function CommandTopic() As String
+            Return "intrasell/" & New MySqlConnectionStringBuilder(GetConnString()).Database & "/commands"
+        End Function
 
         Public Sub RequestCommandDirekt(cmd As IntraSellCommand)
             RaiseEvent CommandRequestEvent(cmd)

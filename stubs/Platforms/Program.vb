@@ -7,7 +7,8 @@ Module Program
     Public DataFolder As String = If(Environment.GetEnvironmentVariable("STUB_DATA"), "/tmp/zalmedor-stub")
 
     Private ReadOnly Routes As New List(Of Func(Of HttpListenerContext, String, Boolean)) From {
-        AddressOf ServiceSms.Route
+        AddressOf ServiceSms.Route,
+        AddressOf Ninja.Route
     }
 
     Sub Main()

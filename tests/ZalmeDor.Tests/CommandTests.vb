@@ -1,0 +1,106 @@
+Imports IntraSell_DLL
+Imports IntraSell_Net_Base
+
+''' <summary>IntraSell's commands through IntraSellCommandListener, and the Ninja courier booking.</summary>
+Public Class CommandTests
+    Private Shared nextOrder As Integer = 1
+    Private ReadOnly ninjaData As String = Path.Combine(StubData, "ninja")
+
+    Public Sub New()
+        Init()
+        Settings.Write("Ninja_api_url", StubUrl & "/api/v1/talsavik/webhook/order")
+        Settings.Write("Ninja_api_key", "ninja-key")
+        Settings.Write("Ninja_restaurant_id", "132")
+        StartProgram()
+    End Sub
+
+    ''' <summary>Books an order of the system through the standard import; returns its AU number.</summary>
+    Private Function BookOrder(system As String) As Integer
+        Dim id = $"cmd{DbName}{nextOrder}"
+        nextOrder += 1
+        Dim file = Path.Combine(NewFolder("commands", "in").Replace("\", "/"), id & ".xml")
+        Directory.CreateDirectory(Path.Combine(Root, "commands", "ok"))
+        IO.File.WriteAllText(file, IO.File.ReadAllText("empty_lieferservice_template.xml").
+            Replace("@products", "<product><productid>p1</productid><number>2</number><name>Pizza Margherita</name><price>9.50</price><categoryname>Pizza</categoryname></product>").
+            Replace("@code", id).Replace("@restaurantid", "R1").Replace("@orderdate", "2026-12-15T18:00:00").Replace("@deliverytime", "2026-12-15 19:00").Replace("@delivery", "true").
+            Replace("@lastname", "Huber").Replace("@firstname", "Eva").Replace("@customertelephone", "+43 660 1234").
+            Replace("@street", "Hauptstraße").Replace("@housenumber", "5").Replace("@postcode", "1010").Replace("@city", "Wien").
+            Replace("@total", "19.00").Replace("@deliverycosts", "0").Replace("@electronicallypaid", "false").Replace("@paymentmethod", "CASH"))
+        Ui(Sub() Call New ExtractVorgangBradaVik().LoadFile(file.Replace("/", "\"), system, Nothing, True))
+        Return CInt(Scalar("SELECT Nummer FROM buchVorgang WHERE Woher = @p0", $"{system}:orderid:{id}"))
+    End Function
+
+    Private Sub Send(cmd As IntraSellCommand)
+        Ui(Sub() RequestCommandDirekt(cmd))
+    End Sub
+
+    Private Function Status(nummer As Integer, text As String) As IntraSellVorgangStatusCommand
+        Return New IntraSellVorgangStatusCommand With {.Typ = "AU", .Nummer = nummer, .Status = text, .command = IntraSellCommands.Status}
+    End Function
+
+    Private Function Eigenschaft(nummer As Integer, name As String) As Object
+        Return Scalar("SELECT Value FROM buchvorgaengeeigenschaften WHERE VorgangTyp = 'AU' AND Nummer = @p0 AND Name = @p1", nummer, name)
+    End Function
+
+    <Fact>
+    Public Sub WirdZugestelltBooksANinjaCourierOnceWithinFiveSeconds()
+        Dim nummer = BookOrder("VIP")
+
+        Send(Status(nummer, "WIRD ZUGESTELLT"))
+
+        Dim booking = JObjectFile(Path.Combine(ninjaData, "bookings", Uri.EscapeDataString($"ninja:132:AU{nummer}") & ".json"))
+        Assert.Equal("Pizza Margherita", CStr(booking("items")(0)("name")))
+        Assert.Equal("Huber", CStr(booking("dropoff_location")("contact")("last_name")))
+        Assert.Contains("""id"": ""delivery-", CStr(Eigenschaft(nummer, "Send order for delivery response")))
+        Assert.Equal("ZUGESTELLUNG BEAUFTRAGT", Scalar("SELECT Status FROM buchVorgang WHERE Typ = 'AU' AND Nummer = @p0", nummer))
+        Assert.Contains(OpenForms(Of Achtung), Function(a) Ui(Function() a.TextBoxText.Text).Contains("Fahrer wurde beauftragt"))
+
+        Send(Status(nummer, "WIRD ZUGESTELLT"))
+        Assert.Equal("SKIPPED_DUPLICATE_REQUEST", Eigenschaft(nummer, "Send order for delivery response"))
+        Threading.Thread.Sleep(5000)
+        CloseWindows(Of Achtung)()
+        Send(Status(nummer, "WIRD ZUGESTELLT"))
+        Assert.Contains("exists", CStr(Eigenschaft(nummer, "Send order for delivery response")))
+        Assert.Empty(OpenForms(Of Achtung))
+    End Sub
+
+    <Fact>
+    Public Sub CommandsForUnparsableOriginOrSystemWithoutHandlerAreOnlyRecorded()
+        Dim unparsable = BookOrder("VIP")
+        Scalar("UPDATE buchVorgang SET Woher = 'weborder' WHERE Typ = 'AU' AND Nummer = @p0", unparsable)
+        Dim noHandler = BookOrder("foodraum")
+
+        Send(Status(unparsable, "KUECHE"))
+        Send(New IntraSellVorgangInfoCommand With {.Typ = "AU", .Nummer = noHandler, .Info = "20"})
+
+        Assert.Null(Eigenschaft(unparsable, "ZalmeDor:CommandRequestHandler"))
+        Assert.Contains("""Info"":""20""", CStr(Eigenschaft(noHandler, "ZalmeDor:CommandRequestHandler")))
+        Assert.Equal(0L, Scalar("SELECT COUNT(*) FROM buchvorgaengeeigenschaften WHERE Nummer IN (@p0, @p1) AND Name LIKE 'Send order%'", unparsable, noHandler))
+    End Sub
+
+    <Fact>
+    Public Sub VipStatusIsOnlyLoggedAndRecorded()
+        Dim nummer = BookOrder("VIP")
+
+        Send(Status(nummer, "KUECHE"))
+
+        Assert.Equal("VIP order status sent", Eigenschaft(nummer, "Send order status VIP"))
+        Assert.Contains("VIPConfirm in BradaVik client ist NICHT mehr aktiv!", File.ReadAllText("zalmedor.log"))
+    End Sub
+
+    <Fact>
+    Public Sub CommandPublishedOnTheBrokerReachesTheListener()
+        Dim nummer = BookOrder("VIP")
+        Dim json = Status(nummer, "ABGESCHLOSSEN").Serialize()
+
+        Assert.True(WaitFor(Function()
+                                Process.Start("mosquitto_pub", $"-t {CommandTopic()} -m '{json}'").WaitForExit()
+                                Return Eigenschaft(nummer, "Send order status VIP") IsNot Nothing
+                            End Function))
+        Assert.Contains("ABGESCHLOSSEN", CStr(Eigenschaft(nummer, "ZalmeDor:CommandRequestHandler")))
+    End Sub
+
+    Private Function JObjectFile(file As String) As Newtonsoft.Json.Linq.JObject
+        Return Newtonsoft.Json.Linq.JObject.Parse(IO.File.ReadAllText(file))
+    End Function
+End Class
