@@ -10,7 +10,8 @@ Module Program
         AddressOf ServiceSms.Route,
         AddressOf PosApi.Route,
         AddressOf Takeaway.Route,
-        AddressOf DeliveryHero.Route
+        AddressOf DeliveryHero.Route,
+        AddressOf Ninja.Route
     }
 
     Sub Main()
