@@ -86,13 +86,12 @@ Public Class ucAppSmart
                 CheckBoxAktiv.Checked = False
             End If
 
-            ' There is no default AppSmart address, so the URL is required like the credentials.
             apiURL = settings.Read("appsmart_api_url")
-            TextBoxAPIURL.Text = apiURL
+            ' A missing or empty URL falls back to the designer default, as in the sibling plugins.
             If apiURL Is Nothing OrElse apiURL = "" Then
-                TextBoxAPIURL.BackColor = Color.Red
-                TextBoxAPIURL.Text = "AppSmart API URL hier ..."
-                CheckBoxAktiv.Checked = False
+                apiURL = TextBoxAPIURL.Text
+            Else
+                TextBoxAPIURL.Text = apiURL
             End If
 
             ' The branch is optional (empty = all branches).

@@ -83,14 +83,12 @@ Public Class ucHungryLama
                 CheckBoxAktiv.Checked = False
             End If
 
-            ' There is no default live address (only the sandbox one in HungryLamaClient), so the
-            ' URL is required like the credentials.
+            ' A missing or empty URL falls back to the designer default, as in the sibling plugins.
             Dim api_url = settings.Read("hungrylama_api_url")
-            TextBoxAPIURL.Text = api_url
             If api_url Is Nothing OrElse api_url = "" Then
-                TextBoxAPIURL.BackColor = Color.Red
-                TextBoxAPIURL.Text = "Ihre HungryLama API URL hier ..."
-                CheckBoxAktiv.Checked = False
+                api_url = TextBoxAPIURL.Text
+            Else
+                TextBoxAPIURL.Text = api_url
             End If
 
             ' Working folders are created only if Aktiv survived the checks above.

@@ -7,7 +7,9 @@ Module Program
     Public DataFolder As String = If(Environment.GetEnvironmentVariable("STUB_DATA"), "/tmp/zalmedor-stub")
 
     Private ReadOnly Routes As New List(Of Func(Of HttpListenerContext, String, Boolean)) From {
-        AddressOf ServiceSms.Route
+        AddressOf ServiceSms.Route,
+        AddressOf AppSmart.Route,
+        AddressOf HungryLama.Route
     }
 
     Sub Main()
@@ -43,11 +45,12 @@ Module Program
         Return f
     End Function
 
-    ''' <summary>Appends one request to the platform's received.log.</summary>
-    Public Sub Keep(platform As String, ctx As HttpListenerContext, body As String)
+    ''' <summary>Appends one request to the platform's received.log, with the named headers after Authorization.</summary>
+    Public Sub Keep(platform As String, ctx As HttpListenerContext, body As String, ParamArray headers() As String)
+        Dim more = String.Concat(headers.Select(Function(h) $"{h}: {ctx.Request.Headers(h)}{vbLf}"))
         SyncLock Routes
             File.AppendAllText(Path.Combine(Folder(platform), "received.log"),
-                               $"{ctx.Request.HttpMethod} {ctx.Request.Url.PathAndQuery}{vbLf}Authorization: {ctx.Request.Headers("Authorization")}{vbLf}{body}{vbLf}{vbLf}")
+                               $"{ctx.Request.HttpMethod} {ctx.Request.Url.PathAndQuery}{vbLf}Authorization: {ctx.Request.Headers("Authorization")}{vbLf}{more}{body}{vbLf}{vbLf}")
         End SyncLock
     End Sub
 
