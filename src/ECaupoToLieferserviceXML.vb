@@ -164,7 +164,7 @@ Public Class ECaupoToLieferserviceXML
 
                     Dim dtOrderDate As DateTime = Date.Now
                     Try
-                        TimestampToDate(oeArray("ServerData")("CreateDateTime"))
+                        dtOrderDate = TimestampToDate(oeArray("ServerData")("CreateDateTime"))
                     Catch ex As Exception
                         WriteLog("Cannot parse date" & ex.Message)
                     End Try
@@ -226,7 +226,7 @@ Public Class ECaupoToLieferserviceXML
         Dim basePath As String = Path.GetFullPath(folder + "\")
         Dim fullPath As String = Path.GetFullPath(filename)
         Return fullPath.StartsWith(basePath, StringComparison.OrdinalIgnoreCase) AndAlso
-            String.Equals(Path.GetDirectoryName(fullPath).TrimEnd("\"c), basePath.TrimEnd("\"c), StringComparison.OrdinalIgnoreCase)
+            String.Equals(Path.GetDirectoryName(fullPath).TrimEnd(Path.DirectorySeparatorChar), basePath.TrimEnd(Path.DirectorySeparatorChar), StringComparison.OrdinalIgnoreCase)
     End Function
 
 

@@ -15,9 +15,9 @@ Module HungryLama
         ElseIf ctx.Request.HttpMethod = "POST" AndAlso p.EndsWith("/status") Then
             Dim msg = JObject.Parse(body)
             If Not WasServed("hungrylama", CStr(msg("id"))) Then
-                Answer(ctx, 404, New JObject From {{"error", "unknown order " & CStr(msg("id"))}}.ToString())
+                Answer(ctx, 404, New JObject From {{"error", "unknown order " & CStr(msg("id"))}}.ToString(Newtonsoft.Json.Formatting.None))
             Else
-                Answer(ctx, 200, New JObject From {{"id", msg("id")}, {"status", msg("status")}}.ToString())
+                Answer(ctx, 200, New JObject From {{"id", msg("id")}, {"status", msg("status")}}.ToString(Newtonsoft.Json.Formatting.None))
             End If
         ElseIf ctx.Request.HttpMethod = "GET" Then
             Dim restaurant = p.Substring(p.LastIndexOf("/"c) + 1)

@@ -9,7 +9,9 @@ Module Program
     Private ReadOnly Routes As New List(Of Func(Of HttpListenerContext, String, Boolean)) From {
         AddressOf ServiceSms.Route,
         AddressOf AppSmart.Route,
-        AddressOf HungryLama.Route
+        AddressOf HungryLama.Route,
+        AddressOf ECaupo.Route,
+        AddressOf APro.Route
     }
 
     Sub Main()
