@@ -11,7 +11,9 @@ Module Program
         AddressOf AppSmart.Route,
         AddressOf HungryLama.Route,
         AddressOf ECaupo.Route,
-        AddressOf APro.Route
+        AddressOf APro.Route,
+        AddressOf TalleLor.Route,
+        AddressOf DeinRestaurant.Route
     }
 
     Sub Main()

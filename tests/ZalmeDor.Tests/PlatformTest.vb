@@ -79,6 +79,17 @@ Public MustInherit Class PlatformTest
         Ui(Sub() ModuleGlobal.RequestCommandDirekt(cmd))
     End Sub
 
+    ''' <summary>Clicks the button and picks the file in the open-file dialog it shows (Mono's: "Open", a file name box).</summary>
+    Protected Shared Sub ChooseFile(button As Button, file As String)
+        Ui(Sub() button.BeginInvoke(Sub() button.PerformClick()))
+        Dim dialog = Function() Application.OpenForms.Cast(Of Form).LastOrDefault(Function(f) f.Modal AndAlso f.Text = "Open")
+        Assert.True(WaitFor(Function() dialog() IsNot Nothing))
+        Ui(Sub()
+               dialog().Controls.OfType(Of ComboBox).Single(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = file
+               Find(Of Button)(dialog(), "Open").PerformClick()
+           End Sub)
+    End Sub
+
     Protected Shared Function Basic(user As String, password As String) As String
         Return "Basic " & Convert.ToBase64String(Text.Encoding.ASCII.GetBytes(user & ":" & password))
     End Function
