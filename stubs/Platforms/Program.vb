@@ -2,7 +2,8 @@
 ' be had. One HTTP program on this machine (port $STUB_PORT, default 8088): for each platform it
 ' serves the orders someone put into <data>/<platform>/orders and keeps every request it is sent in
 ' <data>/<platform>/received.log (<data> is $STUB_DATA, default /tmp/zalmedor-stub). Each platform's
-' routes are in a file of their own; a route answers True when it took the request.
+' routes are in a file of their own; a route answers True when it took the request (DeliveryHero's,
+' which takes any .../order/..., comes last).
 Module Program
     Public DataFolder As String = If(Environment.GetEnvironmentVariable("STUB_DATA"), "/tmp/zalmedor-stub")
 
@@ -10,8 +11,14 @@ Module Program
         AddressOf ServiceSms.Route,
         AddressOf PosApi.Route,
         AddressOf Takeaway.Route,
-        AddressOf DeliveryHero.Route,
-        AddressOf Ninja.Route
+        AddressOf AppSmart.Route,
+        AddressOf HungryLama.Route,
+        AddressOf ECaupo.Route,
+        AddressOf APro.Route,
+        AddressOf TalleLor.Route,
+        AddressOf DeinRestaurant.Route,
+        AddressOf Ninja.Route,
+        AddressOf DeliveryHero.Route
     }
 
     Sub Main()
