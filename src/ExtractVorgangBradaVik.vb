@@ -149,7 +149,8 @@ Public Class ExtractVorgangBradaVik
 	End Function
 
 	Private Sub CreateSourceMoveDirectories(ByVal path As String)
-		Dim dir As String = IO.Path.GetDirectoryName(path)
+		' Mono gives the folder with "/", so it is turned back into the program's "\".
+		Dim dir As String = IO.Path.GetDirectoryName(path).Replace("/", "\")
 		' E.g. "C:\data\in" gives "C:\data\ok" and "C:\data\nok".
 		Dim dirOk As String = dir.Replace("\in", "\ok")
 		If (Not (Directory.Exists(dirOk))) Then

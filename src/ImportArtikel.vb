@@ -19,16 +19,18 @@ Public Module ImportArtikel
     End Function
 
     ''' <summary>
-    ''' Returns the ArtNr of the article with this external system and id. A new article gets the next
+    ''' Returns the ArtNr of the article with this external system and id (side dishes come without an
+    ''' id, so an empty id is matched with the name). A new article gets the next
     ''' ArtNr, the name, category, prices and VAT rate; an existing one is left as it is.
     ''' </summary>
     Public Function ImportArtikel(ExtSystem As String, ExternalId As String, Bezeichnung As String, Kategorie As String,
                                   PreisNetto As Decimal, PreisBrutto As Decimal, MWSTSatz As Decimal,
                                   EAN As String, Einheit As String, Lagerartikel As Boolean, ProduktAktivOnline As Boolean,
                                   Beschreibung As String, PreisAktualisieren As Boolean, Gesperrt As Boolean) As Integer
-        Using cmd As New MySqlCommand("select ArtNr from grArtikel where ExternesSystem = @System and ExterneID = @ExterneID")
+        Using cmd As New MySqlCommand("select ArtNr from grArtikel where ExternesSystem = @System and ExterneID = @ExterneID and (ExterneID <> '' or Bezeichnung = @Bezeichnung)")
             cmd.Parameters.AddWithValue("System", ExtSystem)
             cmd.Parameters.AddWithValue("ExterneID", ExternalId)
+            cmd.Parameters.AddWithValue("Bezeichnung", Bezeichnung)
             Dim artNr = FunctionsVars.FirstRow(cmd)
             If Not FunctionsDB.IsNull(artNr) Then Return CInt(artNr)
         End Using

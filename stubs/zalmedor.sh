@@ -12,7 +12,9 @@
 set -e
 cd "$(dirname "$0")/.."
 ROOT=$(pwd)
-export MONO_IOMAP=all LANG=de_AT.UTF-8 STUB_PORT=${STUB_PORT:-8088}
+# The program's folders are written with backslashes (MONO_IOMAP maps them); Mono's native file
+# watcher does not map them, its managed one (MONO_MANAGED_WATCHER) does.
+export MONO_IOMAP=all MONO_MANAGED_WATCHER=1 LANG=de_AT.UTF-8 STUB_PORT=${STUB_PORT:-8088}
 export STUB_DATA=${STUB_DATA:-/tmp/zalmedor-stub}
 HOSTS="www.errorreports.example posapi.takeaway.com pull-posapi.takeaway.com sandbox-pull-posapi.takeaway.com www.talsavik.example"
 
