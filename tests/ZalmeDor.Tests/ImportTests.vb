@@ -7,16 +7,24 @@ Imports IntraSell_Net_Base
 ''' pop-up, the import error dialog and mail, the NOK retry; the import's rules.
 ''' </summary>
 Public Class ImportTests
+    Implements IDisposable
     Private ReadOnly folderIn As String
+    Private ReadOnly direkt As String
     Private form As FormStart
 
     Public Sub New()
         Init()
         folderIn = NewFolder("imp", "in")
+        direkt = NewFolder("direkt", "in")
         Settings.Write("VIP_aktiv", True)
         Settings.Write("VIP_in", folderIn)
         Settings.Write("VIP_restaurant_id", "4711")
         form = StartProgram()
+        CloseAll(Of PopUp)()
+    End Sub
+
+    ''' <summary>Pop-ups are no taskbar windows, so a restart of the program leaves them open.</summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
         CloseAll(Of PopUp)()
     End Sub
 
@@ -33,8 +41,8 @@ Public Class ImportTests
         Assert.Equal(6L, Scalar("SELECT COUNT(DISTINCT g.ArtNr) FROM `buchvorgang-artikel` a JOIN buchVorgang v USING (Typ, Nummer) JOIN grArtikel g ON g.ArtNr = a.ArtNr AND g.Bezeichnung = a.Bezeichnung WHERE v.Woher = @p0", woher))
         Assert.Equal("EXTERNE_REFERENZ=REF-1001; EXTERNE_RESTAURANT_ID=4711", Scalar("SELECT GROUP_CONCAT(CONCAT(Name, '=', Value) ORDER BY Name SEPARATOR '; ') FROM buchvorgaengeeigenschaften e JOIN buchVorgang v ON v.Typ = e.VorgangTyp AND v.Nummer = e.Nummer WHERE v.Woher = @p0", woher))
         Assert.Equal("Huber|Hauptstraße 5, Eingang: 2, Stock: 3, Tür: 12|1010|VIP|Online".Normalize(Text.NormalizationForm.FormKD), Scalar("SELECT CONCAT_WS('|', a.Name, a.Adresse, a.PLZ, a.BHReferenz, s.Kundengruppe) FROM buchVorgang v JOIN ofAdressen a ON a.IDNR = v.KundNr JOIN `ofadressen-settings` s ON s.IDNR = a.IDNR WHERE v.Woher = @p0", woher))
-        Assert.True(File.Exists(OkFile("1001")))
-        Assert.False(File.Exists(InFile("1001")))
+        Assert.True(File.Exists(FileIn(folderIn, "1001", "ok")))
+        Assert.False(File.Exists(FileIn(folderIn, "1001")))
         Dim nummer = Scalar("SELECT Nummer FROM buchVorgang WHERE Woher = @p0", woher)
         Dim popUp = OpenForms(Of PopUp).Single()
         Assert.Equal($"AU {nummer}{vbCrLf}{woher}{vbCrLf}Zustellung 19:15", Ui(Function() popUp.Label.Text))
@@ -43,21 +51,21 @@ Public Class ImportTests
     <Fact>
     Public Sub SameOrderASecondTimeIsNotBookedAgain()
         For i = 1 To 2
-            WriteOrder(folderIn, "1002", OrderXml())
-            Ui(Sub() Call New ExtractVorgangBradaVik().LoadFile(InFile("1002"), "VIP", form.UcVIP1, False))
+            WriteOrder(direkt, "1002", OrderXml())
+            Ui(Sub() Call New ExtractVorgangBradaVik().LoadFile(direkt & "\1002.xml", "VIP", form.UcVIP1, False))
         Next
 
         Assert.Equal(1L, Scalar("SELECT COUNT(*) FROM buchVorgang WHERE Woher = 'VIP:orderid:1002'"))
         Assert.Single(OpenForms(Of PopUp))
-        Assert.True(File.Exists(OkFile("1002")))
-        Assert.False(File.Exists(InFile("1002")))
+        Assert.True(File.Exists(FileIn(direkt, "1002", "ok")))
+        Assert.False(File.Exists(FileIn(direkt, "1002")))
     End Sub
 
     <Fact>
     Public Sub CustomerIsFoundByNamePhoneAndAddressElseCreated()
         Dim kunde = Function(name As String, tel As String)
-                        WriteOrder(folderIn, name, OrderXml(lastname:="Berger", tel:=tel))
-                        Ui(Sub() Call New ExtractVorgangBradaVik().LoadFile(InFile(name), "VIP", form.UcVIP1, False))
+                        WriteOrder(direkt, name, OrderXml(lastname:="Berger", tel:=tel))
+                        Ui(Sub() Call New ExtractVorgangBradaVik().LoadFile(direkt & "\" & name & ".xml", "VIP", form.UcVIP1, False))
                         Return Scalar("SELECT KundNr FROM buchVorgang WHERE Woher = @p0", "VIP:orderid:" & name)
                     End Function
 
@@ -120,7 +128,7 @@ Public Class ImportTests
 
         Ui(Sub() form.FileImportChecks())
 
-        Assert.True(File.Exists(NokFile(name)))
+        Assert.True(File.Exists(FileIn(folderIn, name, "nok")))
         Assert.Equal(0L, Scalar("SELECT COUNT(*) FROM buchVorgang WHERE Woher = @p0", "VIP:orderid:" & name))
         Assert.True(WaitFor(Function() OpenForms(Of Achtung).Any(Function(a) a.Text = "Import Fehler" AndAlso a.TextBoxText.Text.Contains($"{name}.xml vom System VIP konnte nicht verarbeitet werden"))))
         Assert.Empty(Ui(Function() form.ListErrors))
@@ -139,22 +147,15 @@ Public Class ImportTests
 
         Click(dialog.ButtonAktion)
 
-        Assert.True(File.Exists(InFile("1008")))
+        Assert.True(File.Exists(FileIn(folderIn, "1008")))
         Ui(Sub() form.FileImportChecks())
         Assert.Equal(1L, Scalar("SELECT COUNT(*) FROM buchVorgang WHERE Woher = 'VIP:orderid:1008'"))
-        Assert.True(File.Exists(OkFile("1008")))
+        Assert.True(File.Exists(FileIn(folderIn, "1008", "ok")))
     End Sub
 
-    Private Function InFile(name As String) As String
-        Return folderIn & "\" & name & ".xml"
-    End Function
-
-    Private Function OkFile(name As String) As String
-        Return (folderIn.Replace("\in", "\ok") & "\" & name & ".xml").Replace("\", "/")
-    End Function
-
-    Private Function NokFile(name As String) As String
-        Return (folderIn.Replace("\in", "\nok") & "\" & name & ".xml").Replace("\", "/")
+    ''' <summary>The file's path in the in folder or the ok/nok folder beside it, for File IO.</summary>
+    Private Shared Function FileIn(folder As String, name As String, Optional subFolder As String = "in") As String
+        Return (folder.Replace("\in", "\" & subFolder) & "\" & name & ".xml").Replace("\", "/")
     End Function
 
     ''' <summary>The texts of the error mails the ServiceSMS stand-in kept that name the text.</summary>

@@ -2,6 +2,7 @@ Imports IntraSell_Net_Base
 
 ''' <summary>The VIP (weborder.pro) plugin: its folder watcher, "Importiere Datei" and "Test Confirm".</summary>
 Public Class VipTests
+    Implements IDisposable
     Private ReadOnly folderIn As String
     Private ReadOnly form As FormStart
 
@@ -14,6 +15,11 @@ Public Class VipTests
         Settings.Write("VIP_in", folderIn)
         Settings.Write("VIP_restaurant_id", "4711")
         form = StartProgram()
+        CloseAll(Of PopUp)()
+    End Sub
+
+    ''' <summary>Pop-ups are no taskbar windows, so a restart of the program leaves them open.</summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
         CloseAll(Of PopUp)()
     End Sub
 
