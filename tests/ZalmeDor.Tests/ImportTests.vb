@@ -133,10 +133,9 @@ Public Class ImportTests
         Assert.True(WaitFor(Function() OpenForms(Of Achtung).Any(Function(a) a.Text = "Import Fehler" AndAlso a.TextBoxText.Text.Contains($"{name}.xml vom System VIP konnte nicht verarbeitet werden"))))
         Assert.Empty(Ui(Function() form.ListErrors))
         Assert.True(WaitFor(Function() Mails(name).Length = 2))
-        Dim kept = Mails(name).OrderBy(Function(m) m.Length).ToArray()
-        Assert.Contains("EmailBetreff:  Import Fehler", kept(0))
-        Assert.Contains("EmailAdresseEmpfaenger: errors@errorreports.example", kept(0))
-        Assert.Contains("<total>n/a</total>", kept(1))
+        Dim dialogMail = Mails(name).Single(Function(m) m.Contains(" Import Fehler" & vbLf))
+        Assert.Contains("EmailAdresseEmpfaenger: errors@errorreports.example", dialogMail)
+        Assert.Contains("<total>n/a</total>", Mails(name).Single(Function(m) m <> dialogMail))
     End Sub
 
     <Fact>

@@ -81,6 +81,7 @@ Public MustInherit Class PlatformTest
 
     ''' <summary>Clicks the button and picks the file in the open-file dialog it shows (Mono's: "Open", a file name box).</summary>
     Protected Shared Sub ChooseFile(button As Button, file As String)
+        ShowTab(button)
         Ui(Sub() button.BeginInvoke(Sub() button.PerformClick()))
         Dim dialog = Function() Application.OpenForms.Cast(Of Form).LastOrDefault(Function(f) f.Modal AndAlso f.Text = "Open")
         Assert.True(WaitFor(Function() dialog() IsNot Nothing))

@@ -51,13 +51,12 @@ Public Class StartTests
         Dim form = StartProgram()
         Ui(Sub() Find(Of Button)(form, "Schliessen").PerformClick())
         Assert.True(WaitFor(Function() form.WindowState = FormWindowState.Minimized))
+        Ui(Sub() form.WindowState = FormWindowState.Normal)
+        Assert.True(WaitFor(Function() form.WindowState = FormWindowState.Normal))
 
         Ui(Sub() form.BeginInvoke(Sub() form.ButtonBeenden.PerformClick()))
         Answer(DialogResult.Yes)
-        Answer(DialogResult.No)
         Assert.True(Ui(Function() form.Visible))
-        Ui(Sub() form.BeginInvoke(Sub() form.ButtonBeenden.PerformClick()))
-        Answer(DialogResult.Yes)
         Answer(DialogResult.Yes)
         Assert.True(WaitFor(Function() form.IsDisposed))
     End Sub

@@ -125,9 +125,27 @@ Public Module TestProgram
         Ui(Sub() GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {EventArgs.Empty}))
     End Sub
 
-    ''' <summary>Answers the open message box.</summary>
+    ''' <summary>Selects the tab page the control is on, as a user does before using it.</summary>
+    Public Sub ShowTab(c As Control)
+        Ui(Sub()
+               Dim page = c.Parent
+               While page IsNot Nothing AndAlso TypeOf page IsNot TabPage
+                   page = page.Parent
+               End While
+               If page IsNot Nothing Then CType(page.Parent, TabControl).SelectedTab = page
+           End Sub)
+    End Sub
+
+    Private answered As Form
+
+    ''' <summary>Clicks the answer's button (Yes, No, ...) in the message box that opened last.</summary>
     Public Sub Answer(result As DialogResult)
-        Assert.True(WaitFor(Function() Application.OpenForms.Cast(Of Form).Any(Function(f) f.Modal)))
-        Ui(Sub() Application.OpenForms.Cast(Of Form).Last(Function(f) f.Modal).DialogResult = result)
+        Dim box As Form = Nothing
+        Assert.True(WaitFor(Function()
+                                box = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(f) f.Modal AndAlso f IsNot answered)
+                                Return box IsNot Nothing
+                            End Function))
+        Ui(Sub() All(box).OfType(Of Button).Single(Function(b) b.Text = result.ToString()).PerformClick())
+        answered = box
     End Sub
 End Module
