@@ -71,13 +71,12 @@ Public Class ucWeborderPro
                 If Not Directory.Exists(incoming) Then
                     Directory.CreateDirectory(incoming)
                 End If
-                ' Replace acts on every "in" in the path, so the default "c:\vip\in\" yields
-                ' "c:\vip\ok\" here and "c:\vip\nok\" below.
-                If Not Directory.Exists(incoming.Replace("in", "ok")) Then
-                    Directory.CreateDirectory(incoming.Replace("in", "ok"))
+                ' The default "c:\vip\in\" yields "c:\vip\ok\" here and "c:\vip\nok\" below.
+                If Not Directory.Exists(incoming.Replace("\in", "\ok")) Then
+                    Directory.CreateDirectory(incoming.Replace("\in", "\ok"))
                 End If
-                If Not Directory.Exists(incoming.Replace("in", "nok")) Then
-                    Directory.CreateDirectory(incoming.Replace("in", "nok"))
+                If Not Directory.Exists(incoming.Replace("\in", "\nok")) Then
+                    Directory.CreateDirectory(incoming.Replace("\in", "\nok"))
                 End If
             End If
 

@@ -32,11 +32,15 @@ Namespace IntraSell_DLL
     End Module
 
     Public Module ModuleMessages
-        ''' <summary>Logs the error; shows it in a message box when show is True.</summary>
+        ''' <summary>Logs the error; shows it in a notice window (not modal, so the timers go on) when show is True.</summary>
         Public Sub HandleAppError(ex As Exception, Optional context As String = Nothing, Optional show As Boolean = False)
             WriteLog(If(context Is Nothing, "", context & ": ") & ex.Message)
             WriteLog(ex)
-            If show Then MessageBox.Show(ex.Message, If(context, "Fehler"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+            If show Then IntraSell_Net_Base.OnUiThread(Sub()
+                                                           Dim notice As New Achtung
+                                                           notice.ShowError(If(context, "Fehler"), ex.Message, Nothing)
+                                                           notice.Show()
+                                                       End Sub)
         End Sub
     End Module
 End Namespace

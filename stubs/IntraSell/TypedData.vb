@@ -37,10 +37,6 @@ Namespace IntraSell_Net_Base
         Protected Friend Sub New(builder As DataRowBuilder)
             MyBase.New(builder)
         End Sub
-
-        Protected Function IsNullColumn(name As String) As Boolean
-            Return IsNull(name)
-        End Function
     End Class
 
     ''' <summary>Inserts added rows into the table's IntraSell table; fills a table from a query.</summary>
