@@ -18,35 +18,22 @@ Public Class CommandTests
     Private Function BookOrder(system As String) As Integer
         Dim id = $"cmd{DbName}{nextOrder}"
         nextOrder += 1
-        Dim file = Path.Combine(NewFolder("commands", "in").Replace("\", "/"), id & ".xml")
+        Dim folder = NewFolder("commands", "in")
         Directory.CreateDirectory(Path.Combine(Root, "commands", "ok"))
-        IO.File.WriteAllText(file, IO.File.ReadAllText("empty_lieferservice_template.xml").
-            Replace("@products", "<product><productid>p1</productid><number>2</number><name>Pizza Margherita</name><price>9.50</price><categoryname>Pizza</categoryname></product>").
-            Replace("@code", id).Replace("@restaurantid", "R1").Replace("@orderdate", "2026-12-15T18:00:00").Replace("@deliverytime", "2026-12-15 19:00").Replace("@delivery", "true").
-            Replace("@lastname", "Huber").Replace("@firstname", "Eva").Replace("@customertelephone", "+43 660 1234").
-            Replace("@street", "Hauptstraße").Replace("@housenumber", "5").Replace("@postcode", "1010").Replace("@city", "Wien").
-            Replace("@total", "19.00").Replace("@deliverycosts", "0").Replace("@electronicallypaid", "false").Replace("@paymentmethod", "CASH"))
-        Ui(Sub() Call New ExtractVorgangBradaVik().LoadFile(file.Replace("/", "\"), system, Nothing, True))
-        Return CInt(Scalar("SELECT Nummer FROM buchVorgang WHERE Woher = @p0", $"{system}:orderid:{id}"))
+        WriteOrder(folder, id, OrderXml())
+        Ui(Sub() Call New ExtractVorgangBradaVik().LoadFile(folder & "\" & id & ".xml", system, Nothing, True))
+        Return Nummer($"{system}:orderid:{id}")
     End Function
-
-    Private Sub Send(cmd As IntraSellCommand)
-        Ui(Sub() RequestCommandDirekt(cmd))
-    End Sub
 
     Private Function Status(nummer As Integer, text As String) As IntraSellVorgangStatusCommand
         Return New IntraSellVorgangStatusCommand With {.Typ = "AU", .Nummer = nummer, .Status = text, .command = IntraSellCommands.Status}
-    End Function
-
-    Private Function Eigenschaft(nummer As Integer, name As String) As Object
-        Return Scalar("SELECT Value FROM buchvorgaengeeigenschaften WHERE VorgangTyp = 'AU' AND Nummer = @p0 AND Name = @p1", nummer, name)
     End Function
 
     <Fact>
     Public Sub WirdZugestelltBooksANinjaCourierOnceWithinFiveSeconds()
         Dim nummer = BookOrder("VIP")
 
-        Send(Status(nummer, "WIRD ZUGESTELLT"))
+        Command(Status(nummer, "WIRD ZUGESTELLT"))
 
         Dim booking = JObjectFile(Path.Combine(ninjaData, "bookings", Uri.EscapeDataString($"ninja:132:AU{nummer}") & ".json"))
         Assert.Equal("Pizza Margherita", CStr(booking("items")(0)("name")))
@@ -55,11 +42,11 @@ Public Class CommandTests
         Assert.Equal("ZUGESTELLUNG BEAUFTRAGT", Scalar("SELECT Status FROM buchVorgang WHERE Typ = 'AU' AND Nummer = @p0", nummer))
         Assert.Contains(OpenForms(Of Achtung), Function(a) Ui(Function() a.TextBoxText.Text).Contains("Fahrer wurde beauftragt"))
 
-        Send(Status(nummer, "WIRD ZUGESTELLT"))
+        Command(Status(nummer, "WIRD ZUGESTELLT"))
         Assert.Equal("SKIPPED_DUPLICATE_REQUEST", Eigenschaft(nummer, "Send order for delivery response"))
         Threading.Thread.Sleep(5000)
         CloseWindows(Of Achtung)()
-        Send(Status(nummer, "WIRD ZUGESTELLT"))
+        Command(Status(nummer, "WIRD ZUGESTELLT"))
         Assert.Contains("exists", CStr(Eigenschaft(nummer, "Send order for delivery response")))
         Assert.Empty(OpenForms(Of Achtung))
     End Sub
@@ -70,8 +57,8 @@ Public Class CommandTests
         Scalar("UPDATE buchVorgang SET Woher = 'weborder' WHERE Typ = 'AU' AND Nummer = @p0", unparsable)
         Dim noHandler = BookOrder("foodraum")
 
-        Send(Status(unparsable, "KUECHE"))
-        Send(New IntraSellVorgangInfoCommand With {.Typ = "AU", .Nummer = noHandler, .Info = "20"})
+        Command(Status(unparsable, "KUECHE"))
+        Command(New IntraSellVorgangInfoCommand With {.Typ = "AU", .Nummer = noHandler, .Info = "20"})
 
         Assert.Null(Eigenschaft(unparsable, "ZalmeDor:CommandRequestHandler"))
         Assert.Contains("""Info"":""20""", CStr(Eigenschaft(noHandler, "ZalmeDor:CommandRequestHandler")))
@@ -82,7 +69,7 @@ Public Class CommandTests
     Public Sub VipStatusIsOnlyLoggedAndRecorded()
         Dim nummer = BookOrder("VIP")
 
-        Send(Status(nummer, "KUECHE"))
+        Command(Status(nummer, "KUECHE"))
 
         Assert.Equal("VIP order status sent", Eigenschaft(nummer, "Send order status VIP"))
         Assert.Contains("VIPConfirm in BradaVik client ist NICHT mehr aktiv!", File.ReadAllText("zalmedor.log"))

@@ -15,7 +15,7 @@ Public Class DeliveryHeroTests
     Public Sub Dispose() Implements IDisposable.Dispose
         Settings.Write("DeliveryHero_POSPLUGIN_aktiv", False)
         Settings.Write("DeliveryHero_POSPLUGIN_sandbox", False)
-        ClosePopUps()
+        CloseAll(Of PopUp)()
     End Sub
 
     ''' <summary>An active plugin on the stand-in for remote id dh-&lt;run&gt;; returns its in folder (ending in "\").</summary>
@@ -105,7 +105,7 @@ Public Class DeliveryHeroTests
 
         PollAndBook(form, form.UcDeliveryHeroPOSPlugin1.TimerOnlineCheck, folderIn, 1)
 
-        Assert.Contains($"GET /DeliveryHeroPOSPlugin/order/dh-{RunId}/D{RunId}{vbLf}Authorization: Basic {Convert.ToBase64String(Text.Encoding.ASCII.GetBytes("mjam-user:mjam-pw"))}", ReceivedSince("deliveryhero", since))
+        Assert.Contains($"GET /DeliveryHeroPOSPlugin/order/dh-{RunId}/D{RunId}{vbLf}Authorization: Basic {Convert.ToBase64String(Text.Encoding.ASCII.GetBytes("mjam-user:mjam-pw"))}", Received("deliveryhero", since))
         Dim n = Nummer(woher)
         Assert.Equal({"mjam", "Zustellung", "Bitte klingeln. Code 1234"},
                      {Scalar("SELECT System FROM buchVorgang WHERE Typ = 'AU' AND Nummer = @p0", n), Scalar("SELECT TransportMethode FROM buchVorgang WHERE Typ = 'AU' AND Nummer = @p0", n), Scalar("SELECT Notiz FROM buchVorgang WHERE Typ = 'AU' AND Nummer = @p0", n)})
@@ -131,10 +131,10 @@ Public Class DeliveryHeroTests
         Click(dh.ButtonTestDownload)
         Assert.True(WaitFor(Function() Xmls(folderIn, "in") = 1))
         Click(dh.ButtonTestDownload)
-        Assert.True(WaitFor(Function() ReceivedSince("deliveryhero", since).Split({vbLf}, StringSplitOptions.None).Count(Function(l) l = "GET /order/test") = 2))
+        Assert.True(WaitFor(Function() Received("deliveryhero", since).Split({vbLf}, StringSplitOptions.None).Count(Function(l) l = "GET /order/test") = 2))
         Ui(Sub() form.FileImportChecks())
 
-        Assert.Equal(1, ReceivedSince("deliveryhero", since).Split({vbLf}, StringSplitOptions.None).Count(Function(l) l = $"GET /order/test/S{RunId}"))
+        Assert.Equal(1, Received("deliveryhero", since).Split({vbLf}, StringSplitOptions.None).Count(Function(l) l = $"GET /order/test/S{RunId}"))
         Dim n = Nummer(woher)
         Assert.Equal("Abholung", Scalar("SELECT TransportMethode FROM buchVorgang WHERE Typ = 'AU' AND Nummer = @p0", n))
         Assert.Equal(True, CBool(Scalar("SELECT Bezahlt FROM buchVorgang WHERE Typ = 'AU' AND Nummer = @p0", n)))
@@ -155,7 +155,7 @@ Public Class DeliveryHeroTests
         Command(New IntraSellVorgangStatusCommand With {.Typ = "AU", .Nummer = n, .Status = "KUECHE", .command = IntraSellCommands.Status})
 
         Dim url = $"POST /DeliveryHeroPOSPlugin/postOrderStatusDeliveryHero/dh-{RunId}/username/mjam-user/password/mjam-pw/remoteOrder/E{RunId}"
-        Dim sent = ReceivedSince("deliveryhero", since).Split({vbLf}, StringSplitOptions.None).Where(Function(l) l.StartsWith("POST ")).ToList()
+        Dim sent = Received("deliveryhero", since).Split({vbLf}, StringSplitOptions.None).Where(Function(l) l.StartsWith("POST ")).ToList()
         Assert.Equal({url & "/status/order_picked_up/deliveryTime/0", url & "/status/order_accepted/deliveryTime/20"}, sent)
         Assert.Equal($"DeliveryHeroPOSPluginClient POSAPI SetOrderStatus OK{{""remoteId"":""dh-{RunId}"",""remoteOrder"":""E{RunId}"",""status"":""order_picked_up"",""deliveryTime"":""0""}}",
                      Eigenschaft(n, "Send order status mjam"))

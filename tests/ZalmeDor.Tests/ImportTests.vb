@@ -203,8 +203,4 @@ Public Module OrderFiles
         Return Regex.Replace(text, "@(\w+)", Function(m) If(values.ContainsKey(m.Groups(1).Value), values(m.Groups(1).Value), ""))
     End Function
 
-    ''' <summary>Closes the open windows of a type.</summary>
-    Public Sub CloseAll(Of T As Form)()
-        Ui(Sub() OpenForms(Of T).ForEach(Sub(f) f.Dispose()))
-    End Sub
 End Module

@@ -65,64 +65,19 @@ Public Class PosApiTests
         Return PutOrderInto(Path.Combine(StubData, "posapi", "orders", Restaurant(nr)), id, withSideDishes)
     End Function
 
-    ''' <summary>Runs a timer's tick as its interval would.</summary>
-    Friend Shared Sub Tick(timer As Timer)
-        Ui(Sub() GetType(Timer).GetMethod("OnTick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(timer, {EventArgs.Empty}))
-    End Sub
-
-    ''' <summary>What the stand-in kept for the platform so far.</summary>
-    Friend Shared Function Received(platform As String) As String
-        Dim f = Path.Combine(StubData, platform, "received.log")
-        Return If(File.Exists(f), File.ReadAllText(f), "")
-    End Function
-
-    ''' <summary>The requests the stand-in kept since the log had length <paramref name="since"/>.</summary>
-    Friend Shared Function ReceivedSince(platform As String, since As Integer) As String
-        Return Received(platform).Substring(since)
-    End Function
-
-    Friend Shared Function Nummer(woher As String) As Integer
-        Return CInt(Scalar("SELECT Nummer FROM buchVorgang WHERE Typ = 'AU' AND Woher = @p0", woher))
-    End Function
-
-    Friend Shared Function Eigenschaft(nummer As Integer, name As String) As Object
-        Return Scalar("SELECT Value FROM buchvorgaengeeigenschaften WHERE VorgangTyp = 'AU' AND Nummer = @p0 AND Name = @p1", nummer, name)
-    End Function
-
-    Friend Shared Sub Command(cmd As IntraSellCommand)
-        Ui(Sub() ModuleGlobal.RequestCommandDirekt(cmd))
-    End Sub
-
     ''' <summary>Polls with the plugin's timer and books every converted file with the program's file check.</summary>
     Friend Shared Sub PollAndBook(form As FormStart, timer As Timer, folderIn As String, count As Integer)
         Tick(timer)
         Assert.True(WaitFor(Function() Xmls(folderIn, "in") + Xmls(folderIn, "ok") = count))
-        For i = 1 To count
-            Ui(Sub() form.FileImportChecks())
-        Next
+        BookAll(form, folderIn, count)
         Assert.Equal(count, Xmls(folderIn, "ok"))
     End Sub
-
-    ''' <summary>How many order files the in folder's sibling (in, ok, nok) holds.</summary>
-    Friend Shared Function Xmls(folderIn As String, sibling As String) As Integer
-        Dim f = folderIn.Replace("\", "/").Replace("/in", "/" & sibling)
-        Return If(Directory.Exists(f), Directory.GetFiles(f, "*.xml").Length, 0)
-    End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
         For Each nr In {"", "2", "3"}
             Settings.Write("bradavik_POSAPI_aktiv" & nr, False)
         Next
-        ClosePopUps()
-    End Sub
-
-    ''' <summary>Closes the order pop-ups the bookings opened (StartProgram leaves them, as they are not in the taskbar).</summary>
-    Friend Shared Sub ClosePopUps()
-        Ui(Sub()
-               For Each p In Application.OpenForms.OfType(Of PopUp).ToList()
-                   p.Dispose()
-               Next
-           End Sub)
+        CloseAll(Of PopUp)()
     End Sub
 
     <Fact>
@@ -174,7 +129,7 @@ Public Class PosApiTests
 
         PollAndBook(form, form.UcLieferservice_POSAPI2.TimerOnlineCheck, folderIn, 2)
 
-        Dim request = ReceivedSince("posapi", since)
+        Dim request = Received("posapi", since)
         Assert.Contains($"GET /1.1/orders/{Restaurant("2")}{vbLf}Authorization: Basic {Convert.ToBase64String(Text.Encoding.ASCII.GetBytes(Restaurant("2") & ":pw2"))}{vbLf}Host: pull-posapi.takeaway.com{vbLf}Apikey: key2", request)
         Assert.Equal(2, Newtonsoft.Json.Linq.JArray.Parse(File.ReadAllText("bradavik_tmp.json")).Count)
         For Each name In {withSides, pickup}
@@ -206,7 +161,7 @@ Public Class PosApiTests
         Dim before = Now.AddMinutes(30).ToUniversalTime().AddSeconds(-1)
         Command(New IntraSellVorgangInfoCommand With {.Typ = "AU", .Nummer = n, .Info = "30"})
 
-        Dim sent = ReceivedSince("posapi", since)
+        Dim sent = Received("posapi", since)
         Dim status = $"{{""id"":""0{RunId}1"", ""status"":""kitchen"", ""key"":""K0{RunId}1"", ""text"":""Order Status KUECHE""}}"
         Assert.Contains($"Host: pull-posapi.takeaway.com{vbLf}Apikey: key{vbLf}{status}", sent)
         Assert.Contains($"Host: posapi.takeaway.com{vbLf}Apikey: key{vbLf}{status}", sent)
@@ -228,14 +183,14 @@ Public Class PosApiTests
         For Each pair In {"NEU:printed", "abgeschlossen:printed", "ANGENOMMEN:in_delivery", "ZUGESTELLT:delivered", "storniert:error"}.Select(Function(x) x.Split(":"c))
             Dim since = Received("posapi").Length
             Command(New IntraSellVorgangStatusCommand With {.Typ = "AU", .Nummer = n, .Status = pair(0), .command = IntraSellCommands.Status})
-            Assert.Contains($"""id"":""0{RunId}2"", ""status"":""{pair(1)}""", ReceivedSince("posapi", since))
+            Assert.Contains($"""id"":""0{RunId}2"", ""status"":""{pair(1)}""", Received("posapi", since))
         Next
         Scalar("DELETE FROM buchvorgaengeeigenschaften WHERE VorgangTyp = 'AU' AND Nummer = @p0 AND Name = 'Send order status bradavikposapi'", n)
         Dim before = Received("posapi").Length
 
         Command(New IntraSellVorgangStatusCommand With {.Typ = "AU", .Nummer = n, .Status = "IN ARBEIT", .command = IntraSellCommands.Status})
 
-        Assert.DoesNotContain($"0{RunId}2", ReceivedSince("posapi", before))
+        Assert.DoesNotContain($"0{RunId}2", Received("posapi", before))
         Assert.Null(Eigenschaft(n, "Send order status bradavikposapi"))
         Assert.Contains("IN ARBEIT", CStr(Eigenschaft(n, "ZalmeDor:CommandRequestHandler")))
     End Sub
@@ -258,7 +213,7 @@ Public Class PosApiTests
         Command(New IntraSellVorgangStatusCommand With {.Typ = "AU", .Nummer = n3, .Status = "ZUGESTELLT", .command = IntraSellCommands.Status})
 
         Assert.Equal("3", Eigenschaft(n3, "ZalmeDor:InstanzNr"))
-        Dim sent = ReceivedSince("posapi", since)
+        Dim sent = Received("posapi", since)
         For Each expected In {("2", second), ("", third)}
             Assert.Contains($"Authorization: Basic {Convert.ToBase64String(Text.Encoding.ASCII.GetBytes(Restaurant(expected.Item1) & ":pw" & expected.Item1))}{vbLf}Host: pull-posapi.takeaway.com{vbLf}Apikey: key{expected.Item1}{vbLf}{{""id"":""{expected.Item2.Split("_"c)(0)}"", ""status"":""delivered""", sent)
         Next
@@ -273,7 +228,7 @@ Public Class PosApiTests
         Click(form.UcLieferservice_POSAPI1.ButtonConfirm)
 
         Dim sandbox = $"POST /1.0/status{vbLf}Authorization: Basic {Convert.ToBase64String(Text.Encoding.ASCII.GetBytes("test-username-123:test-password-123"))}{vbLf}Host: @host{vbLf}Apikey: abc123{vbLf}{{""id"":"""", ""status"":"""", ""key"":"""", ""text"":""""}}"
-        Dim sent = ReceivedSince("posapi", since)
+        Dim sent = Received("posapi", since)
         Assert.Contains(sandbox.Replace("@host", "sandbox-pull-posapi.takeaway.com"), sent)
         Assert.Contains(sandbox.Replace("@host", "posapi.takeaway.com"), sent)
         Assert.True(Ui(Function() form.UcLieferservice_POSAPI1.CheckBoxSandbox.Checked))

@@ -20,7 +20,7 @@ Public Class TakeawayTests
         For Each nr In {"", "2", "3", "4"}
             Settings.Write("takeaway_POSAPI_aktiv" & nr, False)
         Next
-        ClosePopUps()
+        CloseAll(Of PopUp)()
     End Sub
 
     Private Function RemoteId(nr As String) As String
@@ -55,7 +55,7 @@ Public Class TakeawayTests
     End Function
 
     Private Function OrderRequests(nr As String, Optional since As Integer = 0) As Integer
-        Return ReceivedSince("takeaway", since).Split({vbLf}, StringSplitOptions.None).Count(Function(l) l.StartsWith($"GET /DeliveryHeroPOSPlugin/takeaway/order/{RemoteId(nr)}/"))
+        Return Received("takeaway", since).Split({vbLf}, StringSplitOptions.None).Count(Function(l) l.StartsWith($"GET /DeliveryHeroPOSPlugin/takeaway/order/{RemoteId(nr)}/"))
     End Function
 
     <Fact>
@@ -149,7 +149,7 @@ Public Class TakeawayTests
         Click(form.UcTakeaway_POSAPI1.ButtonTestDownload)
         Assert.True(WaitFor(Function() Xmls(folderIn, "in") = 1))
         Click(form.UcTakeaway_POSAPI1.ButtonTestDownload)
-        Assert.True(WaitFor(Function() ReceivedSince("takeaway", since).Split({vbLf}, StringSplitOptions.None).Count(Function(l) l = $"GET /DeliveryHeroPOSPlugin/takeaway/order/{RemoteId("")}") = 2))
+        Assert.True(WaitFor(Function() Received("takeaway", since).Split({vbLf}, StringSplitOptions.None).Count(Function(l) l = $"GET /DeliveryHeroPOSPlugin/takeaway/order/{RemoteId("")}") = 2))
         Ui(Sub() form.FileImportChecks())
 
         Assert.Equal(1, OrderRequests("", since))
@@ -172,7 +172,7 @@ Public Class TakeawayTests
         Command(New IntraSellVorgangStatusCommand With {.Typ = "AU", .Nummer = n, .Status = "abgeschlossen", .command = IntraSellCommands.Status})
         Command(New IntraSellVorgangInfoCommand With {.Typ = "AU", .Nummer = n, .Info = "Fahrer unterwegs"})
 
-        Dim sent = ReceivedSince("takeaway", since)
+        Dim sent = Received("takeaway", since)
         Dim url = $"POST /DeliveryHeroPOSPlugin/takeaway/postOrderStatus/{RemoteId("2")}/restaurant/72{RunId}/apiKey/tk2"
         Assert.Contains($"{url}{vbLf}Authorization: {vbLf}{{""id"":""d{RunId}"", ""status"":""confirmed"", ""key"":""Kd{RunId}"", ""text"":""Order Status abgeschlossen"", ""changedDeliveryTime"":""""}}", sent)
         Assert.Matches($"{url}\nAuthorization: \n{{""id"":""d{RunId}"", ""status"":""confirmed"", ""key"":""Kd{RunId}"", ""text"":""Zustellung Fahrer unterwegs"", ""changedDeliveryTime"":""\d{{4}}-\d\d-\d\dT\d\d:\d\d:\d\d\+00:00""}}", sent)

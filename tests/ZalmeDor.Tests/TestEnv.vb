@@ -149,3 +149,49 @@ Public Module TestProgram
         answered = box
     End Sub
 End Module
+
+''' <summary>The program's work as the tests look at it: timers, commands, booked orders, the stand-in's log.</summary>
+Public Module ProgramSteps
+    ''' <summary>Runs a timer's tick as its interval would.</summary>
+    Public Sub Tick(timer As Windows.Forms.Timer)
+        Ui(Sub() GetType(Windows.Forms.Timer).GetMethod("OnTick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(timer, {EventArgs.Empty}))
+    End Sub
+
+    ''' <summary>Raises an IntraSell command as RequestCommandDirekt does.</summary>
+    Public Sub Command(cmd As IntraSell_DLL.IntraSellCommand)
+        Ui(Sub() IntraSell_Net_Base.RequestCommandDirekt(cmd))
+    End Sub
+
+    ''' <summary>What the stand-in kept for the platform since the log had length since.</summary>
+    Public Function Received(platform As String, Optional since As Integer = 0) As String
+        Dim f = Path.Combine(StubData, platform, "received.log")
+        Return If(File.Exists(f), File.ReadAllText(f), "").Substring(since)
+    End Function
+
+    ''' <summary>How many order files the in folder's sibling (in, ok, nok) holds.</summary>
+    Public Function Xmls(folderIn As String, sibling As String) As Integer
+        Dim f = folderIn.Replace("\", "/").Replace("/in", "/" & sibling)
+        Return If(Directory.Exists(f), Directory.GetFiles(f, "*.xml").Length, 0)
+    End Function
+
+    Public Function Nummer(woher As String) As Integer
+        Return CInt(Scalar("SELECT Nummer FROM buchVorgang WHERE Typ = 'AU' AND Woher = @p0", woher))
+    End Function
+
+    Public Function Eigenschaft(nummer As Integer, name As String) As Object
+        Return Scalar("SELECT Value FROM buchvorgaengeeigenschaften WHERE VorgangTyp = 'AU' AND Nummer = @p0 AND Name = @p1", nummer, name)
+    End Function
+
+    ''' <summary>Runs the program's file check (FormStart's TimerFileImport) until count files are in ok.</summary>
+    Public Sub BookAll(form As FormStart, folderIn As String, count As Integer)
+        Assert.True(WaitFor(Function()
+                                form.FileImportChecks()
+                                Return Xmls(folderIn, "ok") >= count
+                            End Function))
+    End Sub
+
+    ''' <summary>Closes all open windows of a type (pop-ups are no taskbar windows, so a restart leaves them open).</summary>
+    Public Sub CloseAll(Of T As Form)()
+        Ui(Sub() OpenForms(Of T).ForEach(Sub(f) f.Dispose()))
+    End Sub
+End Module
