@@ -6,6 +6,9 @@ Namespace IntraSell_DLL
     Public Class dsAdressen
         Inherits DataSet
 
+        ''' <summary>The columns of ofadressen, shared with dsVorgaenge.</summary>
+        Friend Const AdressenSpalten = "IDNR:Integer,Status:String,Firma:String,Name:String,Vorname:String,Tel:String,Mobil:String,Email:String,AngelegtAn:Date,BHReferenz:String,Adresse:String,PLZ:String,Ort:String"
+
         Public Sub New()
             Tables.Add(New ofadressenDataTable)
             Tables.Add(New _ofadressen_settingsDataTable)
@@ -32,7 +35,7 @@ Namespace IntraSell_DLL
             Inherits TypedTable(Of ofadressenRow)
 
             Public Sub New()
-                MyBase.New("ofadressen", "IDNR:Integer,Status:String,Firma:String,Name:String,Vorname:String,Tel:String,Mobil:String,Email:String,AngelegtAn:Date,BHReferenz:String,Adresse:String,PLZ:String,Ort:String")
+                MyBase.New("ofadressen", AdressenSpalten)
             End Sub
 
             Public Function NewofadressenRow() As ofadressenRow

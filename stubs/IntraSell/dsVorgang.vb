@@ -8,6 +8,11 @@ Namespace IntraSell_Net_Base
     Public Class dsVorgang
         Inherits DataSet
 
+        ''' <summary>The columns of the tables, shared with dsVorgaenge.</summary>
+        Friend Const BuchvorgangSpalten = "System:String,Status:String,KundNr:Integer,Typ:String,Nummer:Integer,Woher:String,Datum:Date,Bezahlt:Boolean,Ausgedruckt:Boolean,Abgeschlossen:Boolean,ErstelltAm:Date,ExterneReferenz:String,TransportMethode:String,Zustellzeit:String,Notiz:String,Summe:Decimal,SummeMWST:Decimal,SummeBrutto:Decimal,ZahlungsMethode:String"
+        Friend Const ArtikelSpalten = "ID:Integer,Nummer:Integer,Typ:String,Stk:Decimal,ArtNr:Integer,Bezeichnung:String,ErstelltAm:Date,Preis_Netto:Decimal,Preis_Brutto:Decimal,MWST:Decimal,MWSTSatz:Decimal"
+        Friend Const EigenschaftenSpalten = "VorgangTyp:String,Nummer:Integer,Name:String,Value:String"
+
         Public Sub New()
             Tables.Add(New buchvorgangDataTable)
             Tables.Add(New _buchvorgang_artikelDataTable)
@@ -34,7 +39,7 @@ Namespace IntraSell_Net_Base
             Inherits TypedTable(Of buchvorgangRow)
 
             Public Sub New()
-                MyBase.New("buchvorgang", "System:String,Status:String,KundNr:Integer,Typ:String,Nummer:Integer,Woher:String,Datum:Date,Bezahlt:Boolean,Ausgedruckt:Boolean,Abgeschlossen:Boolean,ErstelltAm:Date,ExterneReferenz:String,TransportMethode:String,Zustellzeit:String,Notiz:String,Summe:Decimal,SummeMWST:Decimal,SummeBrutto:Decimal,ZahlungsMethode:String")
+                MyBase.New("buchvorgang", BuchvorgangSpalten)
             End Sub
 
             Public Sub AddbuchvorgangRow(row As buchvorgangRow)
@@ -46,7 +51,7 @@ Namespace IntraSell_Net_Base
             Inherits TypedTable(Of _buchvorgang_artikelRow)
 
             Public Sub New()
-                MyBase.New("buchvorgang-artikel", "ID:Integer,Nummer:Integer,Typ:String,Stk:Decimal,ArtNr:Integer,Bezeichnung:String,ErstelltAm:Date,Preis_Netto:Decimal,Preis_Brutto:Decimal,MWST:Decimal,MWSTSatz:Decimal")
+                MyBase.New("buchvorgang-artikel", ArtikelSpalten)
             End Sub
         End Class
 
@@ -54,7 +59,7 @@ Namespace IntraSell_Net_Base
             Inherits TypedTable(Of buchvorgaengeeigenschaftenRow)
 
             Public Sub New()
-                MyBase.New("buchvorgaengeeigenschaften", "VorgangTyp:String,Nummer:Integer,Name:String,Value:String")
+                MyBase.New("buchvorgaengeeigenschaften", EigenschaftenSpalten)
             End Sub
         End Class
 
@@ -392,7 +397,7 @@ Namespace IntraSell_Net_Base
             Inherits TypedTable(Of buchvorgangRow)
 
             Public Sub New()
-                MyBase.New("buchvorgang", "System:String,Status:String,KundNr:Integer,Typ:String,Nummer:Integer,Woher:String,Datum:Date,Bezahlt:Boolean,Ausgedruckt:Boolean,Abgeschlossen:Boolean,ErstelltAm:Date,ExterneReferenz:String,TransportMethode:String,Zustellzeit:String,Notiz:String,Summe:Decimal,SummeMWST:Decimal,SummeBrutto:Decimal,ZahlungsMethode:String")
+                MyBase.New("buchvorgang", dsVorgang.BuchvorgangSpalten)
             End Sub
         End Class
 
@@ -400,7 +405,7 @@ Namespace IntraSell_Net_Base
             Inherits TypedTable(Of ofadressenRow)
 
             Public Sub New()
-                MyBase.New("ofadressen", "IDNR:Integer,Status:String,Firma:String,Name:String,Vorname:String,Tel:String,Mobil:String,Email:String,AngelegtAn:Date,BHReferenz:String,Adresse:String,PLZ:String,Ort:String")
+                MyBase.New("ofadressen", IntraSell_DLL.dsAdressen.AdressenSpalten)
             End Sub
         End Class
 
@@ -408,7 +413,7 @@ Namespace IntraSell_Net_Base
             Inherits TypedTable(Of buchvorgaengeeigenschaftenRow)
 
             Public Sub New()
-                MyBase.New("buchvorgaengeeigenschaften", "VorgangTyp:String,Nummer:Integer,Name:String,Value:String")
+                MyBase.New("buchvorgaengeeigenschaften", dsVorgang.EigenschaftenSpalten)
             End Sub
         End Class
 
@@ -416,7 +421,7 @@ Namespace IntraSell_Net_Base
             Inherits TypedTable(Of _buchvorgang_artikelRow)
 
             Public Sub New()
-                MyBase.New("buchvorgang-artikel", "ID:Integer,Nummer:Integer,Typ:String,Stk:Decimal,ArtNr:Integer,Bezeichnung:String,ErstelltAm:Date,Preis_Netto:Decimal,Preis_Brutto:Decimal,MWST:Decimal,MWSTSatz:Decimal")
+                MyBase.New("buchvorgang-artikel", dsVorgang.ArtikelSpalten)
             End Sub
         End Class
 

@@ -15,20 +15,13 @@ Module DeliveryHero
         Dim o = Regex.Match(url, "(?<!/takeaway)/order/([^/]+)(?:/([^/]+))?$")
         If Not s.Success AndAlso Not o.Success Then Return False
         Keep("deliveryhero", ctx, body)
-        If Not If(ctx.Request.Headers("Authorization"), "").StartsWith("Basic ") Then
+        If Not HasAuth(ctx, "Basic") Then
             Answer(ctx, 401, "{""message"":""Basic authentication needed""}")
         ElseIf s.Success Then
             Dim state As New JObject From {{"remoteId", s.Groups(1).Value}, {"remoteOrder", s.Groups(4).Value}, {"status", s.Groups(5).Value}, {"deliveryTime", s.Groups(6).Value}}
             Answer(ctx, 200, state.ToString(Formatting.None))
         Else
-            Dim orders = Folder("deliveryhero", Path.Combine("orders", o.Groups(1).Value))
-            If Not o.Groups(2).Success Then
-                Answer(ctx, 200, New JArray(Directory.GetFiles(orders, "*.json").OrderBy(Function(f) f).Select(Function(f) Path.GetFileNameWithoutExtension(f))).ToString())
-            ElseIf File.Exists(Path.Combine(orders, o.Groups(2).Value & ".json")) Then
-                Answer(ctx, 200, File.ReadAllText(Path.Combine(orders, o.Groups(2).Value & ".json")))
-            Else
-                Answer(ctx, 404, "{""message"":""no such order""}")
-            End If
+            ListOrAnswerOrder(ctx, Folder("deliveryhero", Path.Combine("orders", o.Groups(1).Value)), If(o.Groups(2).Success, o.Groups(2).Value, Nothing))
         End If
         Return True
     End Function

@@ -12,21 +12,15 @@ Module PosApi
         Dim m = Regex.Match(ctx.Request.Url.AbsolutePath, "^/1\.[01]/(orders/([^/]+)|status)$")
         If Not m.Success Then Return False
         Keep("posapi", ctx, body, "Host", "Apikey")
-        If String.IsNullOrEmpty(ctx.Request.Headers("Apikey")) OrElse Not If(ctx.Request.Headers("Authorization"), "").StartsWith("Basic ") Then
+        If String.IsNullOrEmpty(ctx.Request.Headers("Apikey")) OrElse Not HasAuth(ctx, "Basic") Then
             Answer(ctx, 401, "{""message"":""Apikey and Basic authentication needed""}")
         ElseIf m.Groups(2).Success Then
-            Dim restaurant = m.Groups(2).Value
-            Dim files = Directory.GetFiles(Folder("posapi", Path.Combine("orders", restaurant)), "*.json").OrderBy(Function(f) f).ToList()
-            If files.Count = 0 Then
+            Dim orders = Serve("posapi", subFolder:=m.Groups(2).Value)
+            If orders.Count = 0 Then
                 Answer(ctx, 204, "")
-                Return True
+            Else
+                Answer(ctx, 200, New JArray(orders.Select(Function(t) JToken.Parse(t))).ToString())
             End If
-            Answer(ctx, 200, New JArray(files.Select(Function(f) JToken.Parse(File.ReadAllText(f)))).ToString())
-            For Each f In files
-                Dim served = Path.Combine(Folder("posapi", Path.Combine("served", restaurant)), Path.GetFileName(f))
-                If File.Exists(served) Then File.Delete(served)
-                File.Move(f, served)
-            Next
         Else
             Answer(ctx, 200, JObject.Parse(body).ToString())
         End If

@@ -23,13 +23,7 @@ Module Takeaway
             Case "postOrderStatus"
                 Answer(ctx, 200, JObject.Parse(body).ToString())
             Case Else
-                If Not m.Groups(5).Success Then
-                    Answer(ctx, 200, New JArray(Directory.GetFiles(orders, "*.json").OrderBy(Function(f) f).Select(Function(f) Path.GetFileNameWithoutExtension(f))).ToString())
-                ElseIf File.Exists(Path.Combine(orders, m.Groups(5).Value & ".json")) Then
-                    Answer(ctx, 200, File.ReadAllText(Path.Combine(orders, m.Groups(5).Value & ".json")))
-                Else
-                    Answer(ctx, 404, "{""message"":""no such order""}")
-                End If
+                ListOrAnswerOrder(ctx, orders, If(m.Groups(5).Success, m.Groups(5).Value, Nothing))
         End Select
         Return True
     End Function
