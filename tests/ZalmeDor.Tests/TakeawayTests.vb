@@ -124,11 +124,10 @@ Public Class TakeawayTests
         Click(Plugin(form, "2").ButtonSave)
         Dim since = Received("takeaway").Length
 
-        ' The subscriber may still be connecting: the message is sent again until the relay is asked.
-        For i = 1 To 5
-            Process.Start("mosquitto_pub", $"-t {RemoteId("2")}/takeaway/neworder -m neworder").WaitForExit()
-            If WaitFor(Function() OrderRequests("2", since) > 0, 3) Then Exit For
-        Next
+        ' The subscriber may still be connecting, so the message is kept on the broker (retained) until it
+        ' is there; the topic is this test's own.
+        Dim topic = $"{RemoteId("2")}/takeaway/neworder"
+        Process.Start("mosquitto_pub", $"-r -t {topic} -m neworder").WaitForExit()
 
         Assert.True(WaitFor(Function() Scalar("SELECT COUNT(*) FROM buchVorgang WHERE Woher = @p0", "takeawayposapi:orderid:" & first).Equals(1L), 15))
         Dim n = Nummer("takeawayposapi:orderid:" & first)
