@@ -1,5 +1,5 @@
 ' Stand-in for the maker's IntraSell_Net_Web_Data_DLL library (WebOrderData, ModuleImportVorgang),
-' which can't be had. ImportFile books one order file of the order XML format as an AU order.
+' which can't be had. ImportFile books one order file of the order XML format as an AU order with its customer and totals.
 Imports IntraSell_DLL
 Imports IntraSell_Net_Base
 Imports IntraSell_Net_Base.dsVorgangTableAdapters
@@ -11,7 +11,7 @@ Namespace IntraSell_Net_Web_Data_DLL
     End Class
 
     Public Module ModuleImportVorgang
-        ''' <summary>Books the order of the file (Woher system:orderid:name) with its products; Nothing when it is booked already.</summary>
+        ''' <summary>Books the order of the file (Woher system:orderid:name) with its customer, products and totals; Nothing when it is booked already.</summary>
         Public Function ImportFile(fileName As String, system As String) As dsVorgang.buchvorgangRow
             Dim order As New DataSet
             order.ReadXml(fileName, XmlReadMode.InferSchema)
@@ -24,7 +24,7 @@ Namespace IntraSell_Net_Web_Data_DLL
             v.Nummer = New IntraSellVorgang().GetNewVorgangNummer("AU", 0)
             v.System = system
             v.Status = "Neu"
-            v.KundNr = 0
+            v.KundNr = If(order.Tables("customer") Is Nothing, 0, Kunde(order, system))
             v.Woher = woher
             v.Datum = If(o.Table.Columns.Contains("orderdate"), CDate(o("orderdate")), Now)
             v.ErstelltAm = Now
@@ -47,9 +47,23 @@ Namespace IntraSell_Net_Web_Data_DLL
                 Dim trans = conn.BeginTransaction()
                 Call New buchvorgangTableAdapter With {.Connection = conn}.Update(ds)
                 Call New buchvorgang_artikelTableAdapter With {.Connection = conn}.Update(ds)
+                intrasell.vorgang.SetSummeVorgang(v.Typ, v.Nummer, conn)
                 trans.Commit()
             End Using
             Return v
+        End Function
+
+        ''' <summary>The customer in ofAdressen with the file's name and address, else a new one made from the file's customer and delivery address.</summary>
+        Private Function Kunde(order As DataSet, system As String) As Integer
+            Dim text = Function(table As String, column As String) If(order.Tables(table)?.Columns.Contains(column), order.Tables(table).Rows(0)(column).ToString(), "")
+            Dim adresse = Trim(text("deliveryaddress", "street") & " " & text("deliveryaddress", "housenumber"))
+            Dim found = FirstRow(Command("SELECT IDNR FROM ofAdressen WHERE Name = @p0 AND Adresse LIKE CONCAT(@p1, '%') ORDER BY IDNR", text("customer", "lastname"), adresse))
+            If found IsNot Nothing Then Return CInt(found)
+            Dim idnr = intrasell.vars.NextId("ofAdressen", "IDNR", "", True)
+            FirstRow(Command("INSERT INTO ofAdressen (IDNR, Status, Firma, Name, Vorname, Tel, Email, AngelegtAn, BHReferenz, Adresse, PLZ, Ort) VALUES (@p0, 'Neu', @p1, @p2, @p3, @p4, @p5, NOW(), @p6, @p7, @p8, @p9)",
+                             idnr, text("customer", "customerbusinessname"), text("customer", "lastname"), text("customer", "firstname"), text("customer", "customertelephone"),
+                             text("customer", "email"), system, adresse, text("deliveryaddress", "postcode"), text("deliveryaddress", "city")))
+            Return idnr
         End Function
     End Module
 End Namespace

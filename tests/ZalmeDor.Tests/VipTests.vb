@@ -47,6 +47,7 @@ Public Class VipTests
 
         Assert.True(WaitFor(Function() CLng(Scalar("SELECT COUNT(*) FROM buchVorgang WHERE Woher = 'VIP:orderid:2002'")) = 1))
         Assert.Equal("Pizza Margherita 2 9.9", Scalar("SELECT CONCAT_WS(' ', Bezeichnung, CAST(Stk AS DOUBLE), CAST(Preis_Brutto AS DOUBLE)) FROM `buchvorgang-artikel` a JOIN buchVorgang v USING (Typ, Nummer) WHERE v.Woher = 'VIP:orderid:2002' AND ID = 1"))
+        Assert.Equal("Huber|Hauptstraße 5|21.4000", Scalar("SELECT CONCAT_WS('|', a.Name, LEFT(a.Adresse, 13), v.SummeBrutto) FROM buchVorgang v JOIN ofAdressen a ON a.IDNR = v.KundNr WHERE v.Woher = 'VIP:orderid:2002'"))
         Assert.True(File.Exists(chosen))
         Assert.Empty(OpenForms(Of PopUp))
     End Sub
