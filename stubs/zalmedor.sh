@@ -1,10 +1,10 @@
 #!/bin/bash
 # Sets up and starts, on this machine, what ZalmeDor needs and can't have from outside: MariaDB with
 # the IntraSell database, the mosquitto broker, the hosts the code names (www.errorreports.example,
-# posapi.takeaway.com, pull-posapi.takeaway.com, sandbox-pull-posapi.takeaway.com,
-# www.talsavik.example) pointed at this machine, TLS for them from a local certificate authority
-# (nginx in front of the platform stand-in, also on localhost:44398), and the platform stand-in
-# (stubs/Platforms) on port $STUB_PORT (8088).
+# posapi.takeaway.com, pull-posapi.takeaway.com, sandbox-pull-posapi.takeaway.com, www.talsavik.example,
+# www.vendor.example, talsavik-dev-hungrylama-at.azurewebsites.net) pointed at this machine, TLS for
+# them from a local certificate authority (nginx in front of the platform stand-in, also on
+# localhost:44398), and the platform stand-in (stubs/Platforms) on port $STUB_PORT (8088).
 #   stubs/zalmedor.sh install   Debian packages (mono-complete mariadb-server mosquitto mosquitto-clients xvfb openbox nginx)
 #   stubs/zalmedor.sh services  starts the services above
 #   stubs/zalmedor.sh test      install, services, build, tests (on Xvfb)
@@ -16,7 +16,8 @@ ROOT=$(pwd)
 # watcher does not map them, its managed one (MONO_MANAGED_WATCHER) does.
 export MONO_IOMAP=all MONO_MANAGED_WATCHER=1 LANG=de_AT.UTF-8 STUB_PORT=${STUB_PORT:-8088}
 export STUB_DATA=${STUB_DATA:-/tmp/zalmedor-stub}
-HOSTS="www.errorreports.example posapi.takeaway.com pull-posapi.takeaway.com sandbox-pull-posapi.takeaway.com www.talsavik.example"
+HOSTS="www.errorreports.example posapi.takeaway.com pull-posapi.takeaway.com sandbox-pull-posapi.takeaway.com www.talsavik.example
+  www.vendor.example talsavik-dev-hungrylama-at.azurewebsites.net"
 
 install() {
   export DEBIAN_FRONTEND=noninteractive
@@ -33,16 +34,19 @@ services() {
   pgrep -x mosquitto >/dev/null || mosquitto -d
   for h in $HOSTS; do grep -q " $h\$" /etc/hosts || echo "127.0.0.1 $h" >> /etc/hosts; done
   CA=/var/lib/zalmedor-ca
-  if [ ! -f $CA/server.crt ]; then
+  if [ ! -f $CA/ca.crt ]; then
     mkdir -p $CA
     openssl req -x509 -newkey rsa:2048 -nodes -days 3650 -subj "/CN=ZalmeDor local CA" -keyout $CA/ca.key -out $CA/ca.crt 2>/dev/null
-    SAN=$(for h in $HOSTS localhost; do printf "DNS:%s," $h; done)IP:127.0.0.1
-    openssl req -newkey rsa:2048 -nodes -subj "/CN=localhost" -keyout $CA/server.key -out $CA/server.csr 2>/dev/null
-    printf "subjectAltName=%s\n" "$SAN" > $CA/san.ext
-    openssl x509 -req -in $CA/server.csr -CA $CA/ca.crt -CAkey $CA/ca.key -CAcreateserial -days 3650 -extfile $CA/san.ext -out $CA/server.crt 2>/dev/null
     cp $CA/ca.crt /usr/local/share/ca-certificates/zalmedor-ca.crt
     update-ca-certificates >/dev/null
     cert-sync --quiet /etc/ssl/certs/ca-certificates.crt
+  fi
+  # The server certificate is made again whenever the list of hosts changes, so that it names them all.
+  SAN=subjectAltName=$(for h in $HOSTS localhost; do printf "DNS:%s," $h; done)IP:127.0.0.1
+  if [ "$(cat $CA/san.ext 2>/dev/null)" != "$SAN" ]; then
+    openssl req -newkey rsa:2048 -nodes -subj "/CN=localhost" -keyout $CA/server.key -out $CA/server.csr 2>/dev/null
+    echo "$SAN" > $CA/san.ext
+    openssl x509 -req -in $CA/server.csr -CA $CA/ca.crt -CAkey $CA/ca.key -CAcreateserial -days 3650 -extfile $CA/san.ext -out $CA/server.crt 2>/dev/null
   fi
   cat > /etc/nginx/conf.d/zalmedor.conf <<NGINX
 server { listen 80; server_name www.errorreports.example;

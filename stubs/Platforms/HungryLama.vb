@@ -1,5 +1,6 @@
 ' Stand-in for the HungryLama order API (hungrylama_api_url, here
-' http://localhost:<port>/hungrylama/api/v1/order), Basic authentication on every call.
+' http://localhost:<port>/hungrylama/api/v1/order, and the sandbox's
+' https://talsavik-dev-hungrylama-at.azurewebsites.net/api/v1/order through the TLS front), Basic authentication on every call.
 ' GET <url>/<restaurant id> answers that restaurant's waiting orders (<data>/hungrylama/orders/<id>.json,
 ' one order each in the POS API's JSON with "restaurantId") as a JSON array; POST <url>/status takes
 ' the status of an order given out and answers its id and status.
@@ -8,7 +9,7 @@ Imports Newtonsoft.Json.Linq
 Module HungryLama
     Function Route(ctx As HttpListenerContext, body As String) As Boolean
         Dim p = ctx.Request.Url.AbsolutePath
-        If Not p.StartsWith("/hungrylama/") Then Return False
+        If Not p.StartsWith("/hungrylama/") AndAlso ctx.Request.Url.Host <> "talsavik-dev-hungrylama-at.azurewebsites.net" Then Return False
         Keep("hungrylama", ctx, body)
         If Not HasAuth(ctx, "Basic") Then
             Answer(ctx, 401, "{""error"":""unauthorized""}")
