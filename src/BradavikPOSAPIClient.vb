@@ -161,7 +161,7 @@ Public Class BradavikPOSAPIClient
   Private Async Function GetOrdersAsync(settings As TakeawaySettings) As Task(Of String)
 
     Dim wc As WebClient = GetWebClient(settings)
-    Dim url As String = settings.OrdersUrl.Replace("<RestaurantId>", settings.username)
+    Dim url As String = settings.OrdersUrl.Replace("<RestaurantId>", settings.restaurantid)
 
     IntraSell_DLL.ModuleLog.WriteLog("Lieferservice POSAPI call " & url)
 

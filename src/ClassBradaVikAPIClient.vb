@@ -100,7 +100,7 @@ Public Class BradavikPOSAPIClient
         Dim webClient = GetWebClient(settings)
 
         Dim url As String = settings.OrdersUrl
-        url = url.Replace("<RestaurantId>", settings.username)
+        url = url.Replace("<RestaurantId>", settings.restaurantid)
         ModuleLog.WriteLog("Lieferservice POSAPI call " & url)
 
         Return Await webClient.DownloadStringTaskAsync(url)

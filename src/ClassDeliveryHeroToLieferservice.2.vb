@@ -33,7 +33,6 @@ Public Class ClassDeliveryHeroToLieferservice
             End If
 
             If Not geladeneDataien.Contains(filename) Then
-                geladeneDataien.Add(filename)
 
                 template = template.Replace("@restaurantid", json("platformRestaurant")("id"))
                 template = template.Replace("@newcustomer", "true")
@@ -61,8 +60,8 @@ Public Class ClassDeliveryHeroToLieferservice
                 template = template.Replace("@customertelephone", json("customer")("mobilePhone"))
                 template = template.Replace("@email", json("customer")("email"))
 
-                Dim liefern As Boolean = True
-                If Not json("delivery") Is Nothing Then
+                Dim liefern As Boolean = False
+                If TypeOf json("delivery") Is JObject Then
                     liefern = Not json("delivery")("address") Is Nothing
                 End If
 
@@ -204,14 +203,20 @@ Public Class ClassDeliveryHeroToLieferservice
                 template = template.Replace("@subtotal", json("price")("subTotal"))
 
                 Dim jdeliverycosts = json("price")("deliveryFees")
+                Dim deliverycosts As Decimal = 0
                 For Each jdeliverycost In jdeliverycosts
-                    template = template.Replace("@deliverycosts", jdeliverycost("value"))
+                    deliverycosts += Decimal.Parse(jdeliverycost("value").ToString)
                 Next
+                template = template.Replace("@deliverycosts", deliverycosts)
 
                 template = template.Replace("@total", json("price")("grandTotal"))
 
-                Dim zeitl = TimestampToDate(json("delivery")("expectedDeliveryTime"))
-                template = template.Replace("@deliverytime", zeitl)
+                If TypeOf json("delivery") Is JObject Then
+                    Dim zeitl = TimestampToDate(json("delivery")("expectedDeliveryTime"))
+                    template = template.Replace("@deliverytime", zeitl)
+                Else
+                    template = template.Replace("@deliverytime", "")
+                End If
 
                 Dim bestelldatum = TimestampToDate(json("createdAt"))
                 template = template.Replace("@orderdate", bestelldatum)
@@ -222,7 +227,6 @@ Public Class ClassDeliveryHeroToLieferservice
                 template = template.Replace("@delivery", Not ehole)
 
 
-                ' Eintrag merken, damit bei einem zweiten Zugriff die Gerichte nicht doppelt ins xml geschrieben werden
 
 
                 Dim destinationFile As String = filename
@@ -235,6 +239,8 @@ Public Class ClassDeliveryHeroToLieferservice
                 Else
                     ModuleLog.WriteLog("DeliveryHero: File exists " & destinationFile)
                 End If
+                ' Eintrag merken, damit bei einem zweiten Zugriff die Gerichte nicht doppelt ins xml geschrieben werden
+                geladeneDataien.Add(filename)
 
             End If
 

@@ -55,7 +55,6 @@ Public Class ClassDeliveryHeroToLieferservice
         Return res
       End If
 
-      geladeneDataien.Add(name)
 
 
       'Restaurantintern ID des Kunden
@@ -95,7 +94,7 @@ Public Class ClassDeliveryHeroToLieferservice
 
       Dim hatBestellAdresse As Boolean = True
 
-      If obj("delivery") IsNot Nothing Then
+      If TypeOf obj("delivery") Is JObject Then
         hatBestellAdresse = obj("delivery")("address") IsNot Nothing AndAlso obj("delivery")("address").Children().Any()
       Else
         hatBestellAdresse = False
@@ -260,7 +259,7 @@ Public Class ClassDeliveryHeroToLieferservice
 
       mglConfigXML = mglConfigXML.Replace("@total", CStr(obj("price")("grandTotal")))
 
-      If obj("delivery") IsNot Nothing Then
+      If TypeOf obj("delivery") Is JObject Then
         Dim expectedDeliveryTime = TimestampToDate(obj("delivery")("expectedDeliveryTime"))
         mglConfigXML = mglConfigXML.Replace("@deliverytime", expectedDeliveryTime)
       ElseIf obj("pickup") IsNot Nothing Then
@@ -286,6 +285,7 @@ Public Class ClassDeliveryHeroToLieferservice
       Else
         ModuleLog.WriteLog("DeliveryHero: File exists " & name)
       End If
+      geladeneDataien.Add(name)
 
 
     Catch ex As Exception

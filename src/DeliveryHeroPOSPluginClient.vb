@@ -74,18 +74,18 @@ Public Class DeliveryHeroPOSPluginClient
         Try
             WriteLog("DeliveryHeroPOSPluginClient POSAPI SetOrderStatus")
             Dim partialUrl As String = "{remoteId}/username/{username}/password/{password}/remoteOrder/{remoteOrderId}/status/{status}/deliveryTime/{deliveryTime}"
-            partialUrl = partialUrl.Replace("{remoteId}", settings.remoteId)
-            partialUrl = partialUrl.Replace("{username}", settings.username)
-            partialUrl = partialUrl.Replace("{password}", settings.password)
-            partialUrl = partialUrl.Replace("{remoteOrderId}", orderStatus.id)
-            partialUrl = partialUrl.Replace("{status}", orderStatus.status)
-            partialUrl = partialUrl.Replace("{deliveryTime}", orderStatus.minuten)
+            partialUrl = partialUrl.Replace("{remoteId}", Uri.EscapeDataString(settings.remoteId))
+            partialUrl = partialUrl.Replace("{username}", Uri.EscapeDataString(settings.username))
+            partialUrl = partialUrl.Replace("{password}", Uri.EscapeDataString(settings.password))
+            partialUrl = partialUrl.Replace("{remoteOrderId}", Uri.EscapeDataString(orderStatus.id))
+            partialUrl = partialUrl.Replace("{status}", Uri.EscapeDataString(orderStatus.status))
+            partialUrl = partialUrl.Replace("{deliveryTime}", Uri.EscapeDataString(orderStatus.minuten))
 
             Dim url As String = settings.StatusUrl + partialUrl
             Dim client = GetWebClient(settings)
             ' The password is masked only in the log line; the request URL still contains it.
-            WriteLog("DeliveryHeroPOSPluginClient POSAPI call " + url.Replace("/password/" + settings.password + "/", "/password/***/"))
-            ' POST with an empty body; every value travels in the URL path.
+            WriteLog("DeliveryHeroPOSPluginClient POSAPI call " + url.Replace("/password/" + Uri.EscapeDataString(settings.password) + "/", "/password/***/"))
+            ' POST with an empty body; every value travels escaped in the URL path, as the service's route takes them.
             Dim response As String = client.UploadString(url, "")
             Return "DeliveryHeroPOSPluginClient POSAPI SetOrderStatus OK" + response
         Catch ex As Exception

@@ -224,8 +224,9 @@ Public Class ucAppSmart
 
     Private Async Sub DownloadAndConvertXMLOrdersAsync()
         ' The timer is paused while the download is awaited, so a tick cannot start a second
-        ' download; Finally puts back the state it had before.
-        Dim wasEnabled = TimerOnlineCheck.Enabled
+        ' download; Finally puts back the state it had before, or, while another download has it
+        ' paused, the checkbox's state that it follows.
+        Dim wasEnabled = TimerOnlineCheck.Enabled OrElse CheckBoxAktiv.Checked
         Try
             If Me.CheckBoxAktiv.Checked Then
                 TimerOnlineCheck.Enabled = False

@@ -216,9 +216,9 @@ Public Class ucDeliveryHeroPOSPlugin
     ''' </summary>
     Private Async Sub DownloadAndConvertJSONOrders()
         ' Captures the timer state at entry, before the timer is switched off below, so the
-        ' Finally can restore exactly that state. A call made while the timer is off leaves it
-        ' off.
-        Dim timer_enabled As Boolean = TimerOnlineCheck.Enabled
+        ' Finally can restore exactly that state. A call made while another download has the timer
+        ' off restores the checkbox's state, which the timer follows.
+        Dim timer_enabled As Boolean = TimerOnlineCheck.Enabled OrElse CheckBoxAktiv.Checked
         Try
 
             If CheckBoxAktiv.Checked Then

@@ -233,8 +233,9 @@ Public Class ucECaupo
 
     Private Async Sub DownloadAndConvertJSONOrdersAsync()
         ' The timer state is captured before it is paused so the Finally block can put it back. A
-        ' manual download with the timer off leaves it off.
-        Dim wasEnabled = TimerOnlineCheck.Enabled
+        ' download started while another one has the timer off puts back the checkbox's state,
+        ' which the timer follows.
+        Dim wasEnabled = TimerOnlineCheck.Enabled OrElse CheckBoxAktiv.Checked
         Try
             If Me.CheckBoxAktiv.Checked Then
                 ' The timer stays off while the download is awaited, so a tick cannot start a

@@ -238,7 +238,8 @@ Public Class ucHungryLama
     ''' reach only the Catch below, not the caller's Try.
     ''' </summary>
     Private Async Sub DownloadAndConvertJSONOrders()
-        Dim restoreOnlinePruefung As Boolean = TimerOnlineCheck.Enabled
+        ' While another download has the timer off, the stored flag that the timer follows is restored.
+        Dim restoreOnlinePruefung As Boolean = TimerOnlineCheck.Enabled OrElse IsAktiv()
         Try
             If CheckBoxAktiv.Checked Then
                 ' The timer is paused while the request is awaited, so a 30-second tick cannot

@@ -84,6 +84,7 @@ Public Class ucLieferservice_POSAPI
             If username Is Nothing And rest_id IsNot Nothing Then
                 settings.Write("bradavik_POSAPI_restaurant_username" & InstanzNr, rest_id)
                 username = rest_id
+                TextBoxUsername.Text = username
             End If
             If username Is Nothing Then
                 TextBoxUsername.BackColor = Color.Red
@@ -306,7 +307,8 @@ Public Class ucLieferservice_POSAPI
     Private Async Sub DownloadAndConvertJSONOrders()
 
         'The endpoint returns up to 100 orders. To retrieve all available orders repeat the request until the endpoint returns an empty response with a HTTP status 204 (“No Content”).
-        Dim restoreOnlinePruefung As Boolean = TimerOnlineCheck.Enabled
+        ' While another download has the timer off, the stored flag that the timer follows is restored.
+        Dim restoreOnlinePruefung As Boolean = TimerOnlineCheck.Enabled OrElse IsAktiv()
         Try
             If CheckBoxAktiv.Checked Then
                 ' The timer is paused while the request is awaited, so a 30-second tick cannot

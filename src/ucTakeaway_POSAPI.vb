@@ -268,8 +268,9 @@ Public Class ucTakeaway_POSAPI
         ModuleLog.WriteDebug("Takeaway:DownloadAndConvertJSONOrders")
         ' The state is captured before the timer is switched off below, so Finally restores what
         ' was there before. The timer stays off during the awaited download so that further ticks
-        ' cannot start overlapping downloads.
-        Dim oldTimerState As Boolean = TimerOnlineCheck.Enabled
+        ' cannot start overlapping downloads; while another download has it off, the stored flag
+        ' that the timer follows is what was there before.
+        Dim oldTimerState As Boolean = TimerOnlineCheck.Enabled OrElse IsAktiv()
         Try
             If CheckBoxAktiv.Checked Then
                 TimerOnlineCheck.Enabled = False

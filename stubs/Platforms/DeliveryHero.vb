@@ -11,7 +11,8 @@ Imports Newtonsoft.Json.Linq
 Module DeliveryHero
     Function Route(ctx As HttpListenerContext, body As String) As Boolean
         Dim url = ctx.Request.Url.AbsolutePath
-        Dim s = Regex.Match(url, "/postOrderStatusDeliveryHero/([^/]+)/username/([^/]*)/password/([^/]*)/remoteOrder/([^/]+)/status/([^/]+)/deliveryTime/([^/]*)$")
+        ' The status route is matched on the raw path, where escaped values (%23 for "#") stay as sent.
+        Dim s = Regex.Match(ctx.Request.RawUrl, "/postOrderStatusDeliveryHero/([^/]+)/username/([^/]*)/password/([^/]*)/remoteOrder/([^/]+)/status/([^/]+)/deliveryTime/([^/]*)$")
         Dim o = Regex.Match(url, "(?<!/takeaway)/order/([^/]+)(?:/([^/]+))?$")
         If Not s.Success AndAlso Not o.Success Then Return False
         Keep("deliveryhero", ctx, body)

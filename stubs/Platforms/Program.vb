@@ -59,7 +59,7 @@ Module Program
         Dim more = String.Concat(headers.Select(Function(h) $"{h}: {ctx.Request.Headers(h)}{vbLf}"))
         SyncLock Routes
             File.AppendAllText(Path.Combine(Folder(platform), "received.log"),
-                               $"{ctx.Request.HttpMethod} {ctx.Request.Url.PathAndQuery}{vbLf}Authorization: {ctx.Request.Headers("Authorization")}{vbLf}{more}{body}{vbLf}{vbLf}")
+                               $"{ctx.Request.HttpMethod} {ctx.Request.RawUrl}{vbLf}Authorization: {ctx.Request.Headers("Authorization")}{vbLf}{more}{body}{vbLf}{vbLf}")
         End SyncLock
     End Sub
 

@@ -52,7 +52,7 @@ Public Class DeliveryHeroTests
               'discounts':[{'name':'10% Aktion','amount':'2.00'},{'name':'Delivery Fee Discount','amount':'1.00'}],
               'price':{'subTotal':'28.50','deliveryFees':[{'name':'Liefergebühr','value':2.5},{'name':'Kleinbestellzuschlag','value':1.0}],'grandTotal':'30.00'}}",
             "{'token':'@id','code':'C@id','createdAt':'2026-12-15T17:10:00Z','expeditionType':'pickup',
-              'platformRestaurant':{'id':'dh-rest'},'localInfo':{'platform':'Foodora'},'payment':{'remoteCode':'R@id','type':'paid'},
+              'platformRestaurant':{'id':'dh-rest'},'localInfo':{'platform':'Foodora'},'payment':{'remoteCode':'R@id','type':'paid'},'delivery':null,
               'customer':{'firstName':'Dora','lastName':'Wagner','mobilePhone':'+43 664 4445566','email':'dora@example.com'},
               'pickup':{'pickupTime':'2026-12-15T17:40:00Z'},'comments':{'customerComment':''},
               'products':[{'id':'sl1','quantity':1,'name':'Caesar Salad','unitPrice':'8.90','categoryName':'Salate'}],
@@ -144,6 +144,7 @@ Public Class DeliveryHeroTests
     <Fact>
     Public Sub StatusAndInfoGoThroughSetOrderStatusAnUnmappedStatusSendsNothing()
         Dim folderIn = Configure()
+        Settings.Write("DeliveryHero_POSPLUGIN_restaurant_password", "mjam#pw")
         Dim woher = PutOrder("dh-" & RunId, "E" & RunId, False)
         Dim form = StartProgram()
         PollAndBook(form, form.UcDeliveryHeroPOSPlugin1.TimerOnlineCheck, folderIn, 1)
@@ -154,7 +155,7 @@ Public Class DeliveryHeroTests
         Command(New IntraSellVorgangInfoCommand With {.Typ = "AU", .Nummer = n, .Info = "20"})
         Command(New IntraSellVorgangStatusCommand With {.Typ = "AU", .Nummer = n, .Status = "KUECHE", .command = IntraSellCommands.Status})
 
-        Dim url = $"POST /DeliveryHeroPOSPlugin/postOrderStatusDeliveryHero/dh-{RunId}/username/mjam-user/password/mjam-pw/remoteOrder/E{RunId}"
+        Dim url = $"POST /DeliveryHeroPOSPlugin/postOrderStatusDeliveryHero/dh-{RunId}/username/mjam-user/password/mjam%23pw/remoteOrder/E{RunId}"
         Dim sent = Received("deliveryhero", since).Split({vbLf}, StringSplitOptions.None).Where(Function(l) l.StartsWith("POST ")).ToList()
         Assert.Equal({url & "/status/order_picked_up/deliveryTime/0", url & "/status/order_accepted/deliveryTime/20"}, sent)
         Assert.Equal($"DeliveryHeroPOSPluginClient POSAPI SetOrderStatus OK{{""remoteId"":""dh-{RunId}"",""remoteOrder"":""E{RunId}"",""status"":""order_picked_up"",""deliveryTime"":""0""}}",

@@ -83,13 +83,15 @@ Public Class PosApiTests
     <Fact>
     Public Sub SpeichernWritesTheInstanceKeysAktivVersionAndSandboxComeBackOnRestart()
         Settings.Write("bradavik_POSAPI_aktiv2", True)
+        ' A stored restaurant id without username: the username is the id, in the box as in the settings.
+        Settings.Write("bradavik_POSAPI_restaurant_id2", "4711")
+        Settings.Write("bradavik_POSAPI_restaurant_username2", Nothing)
         Dim form = StartProgram()
         Dim ls2 = form.UcLieferservice_POSAPI2
+        Assert.Equal("4711", Ui(Function() ls2.TextBoxUsername.Text))
         Dim folderIn = NewFolder("ls2-save", "in")
         Ui(Sub()
                ls2.TextBoxFolderIn.Text = folderIn
-               ls2.TextBoxRestaurantId.Text = "4711"
-               ls2.TextBoxUsername.Text = "4711"
                ls2.TextBoxPassword.Text = "geheim"
                ls2.TextBoxAPIKEY.Text = "k-4711"
            End Sub)
@@ -122,6 +124,7 @@ Public Class PosApiTests
     <Fact>
     Public Sub PollFetchesTwoOrdersConvertsAndBooksThemForInstance2()
         Dim folderIn = Configure("2")
+        Settings.Write("bradavik_POSAPI_restaurant_username2", "kasse@example.com")
         Dim withSides = PutOrder("2", "2" & RunId & "1", True)
         Dim pickup = PutOrder("2", "2" & RunId & "2", False)
         Dim since = Received("posapi").Length
@@ -130,7 +133,7 @@ Public Class PosApiTests
         PollAndBook(form, form.UcLieferservice_POSAPI2.TimerOnlineCheck, folderIn, 2)
 
         Dim request = Received("posapi", since)
-        Assert.Contains($"GET /1.1/orders/{Restaurant("2")}{vbLf}Authorization: Basic {Convert.ToBase64String(Text.Encoding.ASCII.GetBytes(Restaurant("2") & ":pw2"))}{vbLf}Host: pull-posapi.takeaway.com{vbLf}Apikey: key2", request)
+        Assert.Contains($"GET /1.1/orders/{Restaurant("2")}{vbLf}Authorization: Basic {Convert.ToBase64String(Text.Encoding.ASCII.GetBytes("kasse@example.com:pw2"))}{vbLf}Host: pull-posapi.takeaway.com{vbLf}Apikey: key2", request)
         Assert.Equal(2, Newtonsoft.Json.Linq.JArray.Parse(File.ReadAllText("bradavik_tmp.json")).Count)
         For Each name In {withSides, pickup}
             Assert.True(File.Exists(Path.Combine(folderIn.Replace("\", "/").Replace("/in", "/ok"), name & ".xml")))

@@ -155,6 +155,18 @@ Public Class TakeawayTests
         Dim n = Nummer("takeawayposapi:orderid:" & name)
         Assert.Null(Eigenschaft(n, "ZalmeDor:InstanzNr"))
         Assert.Equal(1, Xmls(folderIn, "ok"))
+
+        ' A download started while the timer's is still running, a new order come in between: the timer
+        ' polls again when both are done.
+        Dim timer = form.UcTakeaway_POSAPI1.TimerOnlineCheck
+        Ui(Sub()
+               Tick(timer)
+               Threading.Thread.Sleep(1000)
+               PutOrder("", "e" & RunId)
+               Click(form.UcTakeaway_POSAPI1.ButtonTestDownload)
+           End Sub)
+        Assert.True(WaitFor(Function() Xmls(folderIn, "in") = 1))
+        Assert.True(Ui(Function() timer.Enabled))
     End Sub
 
     <Fact>
