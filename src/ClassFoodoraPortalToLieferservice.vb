@@ -12,7 +12,7 @@ Public Class ClassFoodoraPortalToLieferservice
     ' Converts the JSON order into an XML order file.
     Public Function Convert(targetFolder As String, inputJSONFilename As String, throwErros As Boolean) As List(Of String) Implements IConverter.Convert
 
-
+        Dim fileNames As New List(Of String)
         Try
             ModuleLog.WriteLog("Mjam convert JSON to files in " & targetFolder)
 
@@ -28,12 +28,15 @@ Public Class ClassFoodoraPortalToLieferservice
 
             Dim orderID As String = jsonContent("orderId")
             Dim filename As String = targetFolder & "\" & orderID & ".xml"
-
+            ' An orderId that would put the file outside targetFolder is skipped.
+            If Not IO.Path.GetFullPath(filename).StartsWith(IO.Path.GetFullPath(targetFolder & "\"), StringComparison.OrdinalIgnoreCase) Then
+                ModuleLog.WriteLog("Mjam ungültige orderId " & orderID)
+                Return fileNames
+            End If
 
             If geladeneDataien.Contains(filename) Then
-                Return Nothing
+                Return fileNames
             End If
-            geladeneDataien.Add(filename)
 
 
             karteivorlage = karteivorlage.Replace("@restaurantid", jsonContent("vendorId"))
@@ -129,6 +132,7 @@ Public Class ClassFoodoraPortalToLieferservice
 
             karteivorlage = karteivorlage.Replace("@subtotal", jsonContent("orderValue"))
             karteivorlage = karteivorlage.Replace("@deliverycosts", 0)
+            karteivorlage = karteivorlage.Replace("@totalDiscount", 0)
             karteivorlage = karteivorlage.Replace("@total", jsonContent("orderValue"))
             karteivorlage = karteivorlage.Replace("@deliverytime", TimestampToDate(jsonContent("placedTimestamp")))
             karteivorlage = karteivorlage.Replace("@orderdate", TimestampToDate(jsonContent("placedTimestamp")))
@@ -147,17 +151,19 @@ Public Class ClassFoodoraPortalToLieferservice
 
                 ModuleLog.WriteLog("Mjam Create File " & filename)
                 IO.File.WriteAllText(filename, karteivorlage)
-
+                fileNames.Add(filename)
             Else
                 ModuleLog.WriteLog("File exists " & filename)
             End If
+            geladeneDataien.Add(filename)
 
 
         Catch ex As Exception
             ModuleLog.WriteLog("Mjam Fehler beim lesen der Datei " & ex.Message)
             ModuleLog.WriteLog("Mjam " & ex.StackTrace)
+            If throwErros Then Throw ex
         End Try
-        Return Nothing
+        Return fileNames
     End Function
 
 

@@ -40,13 +40,13 @@ Public Class ClassMjamRestaurantPartnerToLieferservice
             Dim settings = New JsonSerializerSettings With {.DateFormatHandling = DateFormatHandling.IsoDateFormat, .DateTimeZoneHandling = DateTimeZoneHandling.Local}
             Dim [object] = JsonConvert.DeserializeObject(orders, settings)
             If TypeOf [object] Is JObject Then
-                ConvertOrder([object], targetfolder)
+                ConvertOrder([object], targetfolder, files)
             Else
                 Dim jArray As JArray = JsonConvert.DeserializeObject(orders, settings)
                 Dim order As JObject
 
                 For Each order In jArray
-                    ConvertOrder(order, targetfolder)
+                    ConvertOrder(order, targetfolder, files)
                 Next
 
             End If
@@ -65,12 +65,15 @@ Public Class ClassMjamRestaurantPartnerToLieferservice
     Dim geladeneDataien As New List(Of String)
     Property FilterTage As Integer = 0
 
-    Public Sub ConvertOrder(order As JObject, targetfolder As String)
+    Public Sub ConvertOrder(order As JObject, targetfolder As String, files As List(Of String))
         Dim content = My.Resources.empty_lieferservice_template
         Dim externalid As String = order.Item("externalId")
         Dim filename = targetfolder & "\" & externalid & ".xml"
+        If Not Path.GetFullPath(filename).StartsWith(Path.GetFullPath(targetfolder & "\"), StringComparison.OrdinalIgnoreCase) Then
+            WriteLog("Mjam ungültige externalId " & externalid)
+            Exit Sub
+        End If
         If Not geladeneDataien.Contains(filename) Then
-            geladeneDataien.Add(filename)
             Dim jorder = order
 
 
@@ -189,7 +192,7 @@ Public Class ClassMjamRestaurantPartnerToLieferservice
                 For Each item In order("fees")
                     Dim product As String = "<product>" & vbNewLine & "<productid>@product_productid</productid>" & vbNewLine & "<number>@product_number</number>" & vbNewLine & "<name><![CDATA[@product_name]]></name>" & vbNewLine & "<price>@product_price</price>" & vbNewLine & "<categoryname><![CDATA[@product_categoryname]]></categoryname>" & vbNewLine & "</product>" & vbNewLine
 
-                    product = product.Replace("@product_productid", item("name")) '' identifier
+                    product = product.Replace("@product_productid", System.Security.SecurityElement.Escape(CStr(item("name")))) '' identifier
                     product = product.Replace("@product_number", 1)
                     product = product.Replace("@product_name", item("name"))
                     product = product.Replace("@product_price", item("value"))
@@ -204,7 +207,7 @@ Public Class ClassMjamRestaurantPartnerToLieferservice
                 For Each item In order("discounts")
                     Dim product As String = "<product>" & vbNewLine & "<productid>@product_productid</productid>" & vbNewLine & "<number>@product_number</number>" & vbNewLine & "<name><![CDATA[@product_name]]></name>" & vbNewLine & "<price>@product_price</price>" & vbNewLine & "<categoryname><![CDATA[@product_categoryname]]></categoryname>" & vbNewLine & "</product>" & vbNewLine
 
-                    product = product.Replace("@product_productid", item("name")) '' identifier
+                    product = product.Replace("@product_productid", System.Security.SecurityElement.Escape(CStr(item("name")))) '' identifier
                     product = product.Replace("@product_number", 1)
                     product = product.Replace("@product_name", item("name"))
                     product = product.Replace("@product_price", item("value"))
@@ -224,6 +227,7 @@ Public Class ClassMjamRestaurantPartnerToLieferservice
             '      '' BETRÄGE
             content = content.Replace("@subtotal", payment("total"))
             content = content.Replace("@deliverycosts", 0)
+            content = content.Replace("@totalDiscount", 0)
             content = content.Replace("@total", payment("total"))
 
 
@@ -259,11 +263,13 @@ Public Class ClassMjamRestaurantPartnerToLieferservice
                 If Not File.Exists(filename) Then
                     WriteLog("Mjam Create File " & filename)
                     File.WriteAllText(filename, content)
+                    files.Add(filename)
                 Else
                     WriteLog("File exists " & filename)
                 End If
 
             End If
+            geladeneDataien.Add(filename)
         End If
     End Sub
 

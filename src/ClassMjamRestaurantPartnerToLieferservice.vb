@@ -44,11 +44,11 @@ Public Class ClassMjamRestaurantPartnerToLieferservice
             settings.DateTimeZoneHandling = DateTimeZoneHandling.Local
             Dim obj As Object = JsonConvert.DeserializeObject(sJSON, settings)
             If TypeOf obj Is JObject Then
-                ConvertOrder(obj, targetFolder)
+                ConvertOrder(obj, targetFolder, resultFiles)
             Else
                 Dim orders As JArray = JsonConvert.DeserializeObject(sJSON, settings)
                 For Each order As JObject In orders
-                    ConvertOrder(order, targetFolder)
+                    ConvertOrder(order, targetFolder, resultFiles)
                 Next
             End If
             Return resultFiles
@@ -60,8 +60,8 @@ Public Class ClassMjamRestaurantPartnerToLieferservice
         Return Nothing
     End Function
 
-    'Konvertiert eine Order
-    Public Sub ConvertOrder(order As JObject, targetFolder As String)
+    'Konvertiert eine Order; eine geschriebene Datei kommt in resultFiles
+    Public Sub ConvertOrder(order As JObject, targetFolder As String, resultFiles As List(Of String))
         Dim template As String = My.Resources.empty_lieferservice_template
         Dim id As String = order.Item("externalId").ToString
         If Not IsPlainFileName(id) Then
@@ -70,7 +70,6 @@ Public Class ClassMjamRestaurantPartnerToLieferservice
         End If
         Dim filename As String = targetFolder & "\" & id & ".xml"
         If geladeneDataien.Contains(filename) Then Exit Sub 'Doppelte Notification ignorieren
-        geladeneDataien.Add(filename)
 
         template = template.Replace("@restaurantid", CStr(order.Item("externalRestaurantId")))
         template = template.Replace("@newcustomer", "true")
@@ -180,7 +179,7 @@ Public Class ClassMjamRestaurantPartnerToLieferservice
 <categoryname><![CDATA[@product_categoryname]]></categoryname>
 </product>
 "
-                sProduct = sProduct.Replace("@product_productid", CStr(fee.Item("name")))
+                sProduct = sProduct.Replace("@product_productid", System.Security.SecurityElement.Escape(CStr(fee.Item("name"))))
                 sProduct = sProduct.Replace("@product_number", 1)
                 sProduct = sProduct.Replace("@product_name", CStr(fee.Item("name")))
                 sProduct = sProduct.Replace("@product_price", CStr(fee.Item("value")))
@@ -200,7 +199,7 @@ Public Class ClassMjamRestaurantPartnerToLieferservice
 <categoryname><![CDATA[@product_categoryname]]></categoryname>
 </product>
 "
-                sProduct = sProduct.Replace("@product_productid", CStr(fee.Item("name")))
+                sProduct = sProduct.Replace("@product_productid", System.Security.SecurityElement.Escape(CStr(fee.Item("name"))))
                 sProduct = sProduct.Replace("@product_number", 1)
                 sProduct = sProduct.Replace("@product_name", CStr(fee.Item("name")))
                 sProduct = sProduct.Replace("@product_price", CStr(fee.Item("value")))
@@ -212,6 +211,7 @@ Public Class ClassMjamRestaurantPartnerToLieferservice
 
         template = template.Replace("@subtotal", CStr(payment("total")))
         template = template.Replace("@deliverycosts", 0)
+        template = template.Replace("@totalDiscount", 0)
         template = template.Replace("@total", CStr(payment("total")))
         Dim deliveryTime As DateTime = UTCToDate(order.Item("deliverAt").ToString)
 
@@ -244,10 +244,12 @@ Public Class ClassMjamRestaurantPartnerToLieferservice
             If Not File.Exists(filename) Then
                 ModuleLog.WriteLog("Mjam Create File " & filename)
                 File.WriteAllText(filename, template)
+                resultFiles.Add(filename)
             Else
                 ModuleLog.WriteLog("File exists " & filename)
             End If
         End If
+        geladeneDataien.Add(filename)
 
     End Sub
 
@@ -294,6 +296,7 @@ Public Class ClassMjamRestaurantPartnerToLieferservice
     Private Shared Function IsPlainFileName(name As String) As Boolean
         If String.IsNullOrEmpty(name) Then Return False
         If name = "." OrElse name = ".." Then Return False
+        If name.Contains("\") Then Return False
         Return name.IndexOfAny(Path.GetInvalidFileNameChars()) < 0
     End Function
 End Class

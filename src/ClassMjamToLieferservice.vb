@@ -13,14 +13,12 @@ Public Class ClassMjamToLieferservice
     ' Converts the JSON orders into XML order files.
     Public Function Convert(targetFolder As String, inputJSONFilename As String, throwErros As Boolean) As List(Of String) Implements IConverter.Convert
 
-
+        Dim fileNames As New List(Of String)
         Try
             ModuleLog.WriteLog("Mjam convert JSON to files in " & targetFolder)
 
             Dim inputjson = IO.File.ReadAllText(inputJSONFilename)
             Dim jsonContent As JArray = JsonConvert.DeserializeObject(inputjson)
-
-            Dim fileNames As New List(Of String)
 
             ' Iterate every JOrder
             For Each currentJToken As JObject In jsonContent
@@ -31,11 +29,15 @@ Public Class ClassMjamToLieferservice
 
                 Dim orderID As String = currentJToken("externalId")
                 Dim filename As String = targetFolder & "\" & orderID & ".xml"
+                ' An externalId that would put the file outside targetFolder is skipped.
+                If Not IO.Path.GetFullPath(filename).StartsWith(IO.Path.GetFullPath(targetFolder & "\"), StringComparison.OrdinalIgnoreCase) Then
+                    ModuleLog.WriteLog("Mjam ungültige externalId " & orderID)
+                    Continue For
+                End If
 
                 If geladeneDataien.Contains(filename) Then
                     Continue For
                 End If
-                geladeneDataien.Add(filename)
 
                 karteivorlage = karteivorlage.Replace("@restaurantid", currentJToken("externalRestaurantId"))
 
@@ -138,7 +140,7 @@ Public Class ClassMjamToLieferservice
 </product>
 "
 
-                        product_string = product_string.Replace("@product_productid", orderitem2("name"))
+                        product_string = product_string.Replace("@product_productid", System.Security.SecurityElement.Escape(CStr(orderitem2("name"))))
                         product_string = product_string.Replace("@product_number", 1)
                         product_string = product_string.Replace("@product_name", orderitem2("name"))
                         product_string = product_string.Replace("@product_price", orderitem2("value"))
@@ -162,7 +164,7 @@ Public Class ClassMjamToLieferservice
 "
 
 
-                        product_string = product_string.Replace("@product_productid", disc("name"))
+                        product_string = product_string.Replace("@product_productid", System.Security.SecurityElement.Escape(CStr(disc("name"))))
                         product_string = product_string.Replace("@product_number", 1)
                         product_string = product_string.Replace("@product_name", disc("name"))
                         product_string = product_string.Replace("@product_price", disc("value"))
@@ -177,7 +179,7 @@ Public Class ClassMjamToLieferservice
 
                 karteivorlage = karteivorlage.Replace("@subtotal", currentJToken("total"))
                 karteivorlage = karteivorlage.Replace("@deliverycosts", 0)
-
+                karteivorlage = karteivorlage.Replace("@totalDiscount", 0)
                 karteivorlage = karteivorlage.Replace("@total", currentJToken("total"))
                 Dim startweis = TimestampToDate(currentJToken("deliverAt"))
                 karteivorlage = karteivorlage.Replace("@deliverytime", startweis)
@@ -196,14 +198,16 @@ Public Class ClassMjamToLieferservice
                 Else
                     ModuleLog.WriteLog("File exists " & filename)
                 End If
+                geladeneDataien.Add(filename)
 
             Next currentJToken
 
         Catch ex As Exception
             ModuleLog.WriteLog("Mjam Fehler beim lesen der Datei " & ex.Message)
             ModuleLog.WriteLog("Mjam " & ex.StackTrace)
+            If throwErros Then Throw ex
         End Try
-        Return Nothing
+        Return fileNames
     End Function
 
 
