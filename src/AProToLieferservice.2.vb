@@ -37,12 +37,13 @@ Public Class AProToLieferservice
                 End If
 
                 temp = temp.Replace("@restaurantid", CStr(order("locationName")))
+                temp = temp.Replace("@code", orderid)
                 temp = temp.Replace("@newcustomer", "true")
                 temp = temp.Replace("@source", CStr(order("metaData")("appDetails")("appName")))
 
                 'Kommentar
                 Dim note As String = order("note")
-                temp = temp.Replace("@customerremarks", CStr(order("note")))
+                temp = temp.Replace("@customerremarks", CStr(order("note"))?.Replace("]]>", "]]]]><![CDATA[>"))
 
                 If order("hasPaymentDetails") Then
                     temp = temp.Replace("@paymentreference", CStr(order("paymentDetails")))
@@ -143,13 +144,14 @@ Public Class AProToLieferservice
                 End Try
 
                 '--- Lieferart ---
-                Dim lieferart = IIf(order("takeaway"), "Zustellung", "Abholung")
+                Dim lieferart = IIf(order("takeaway"), "Abholung", "Zustellung")
                 If CInt(order("orderType")) = 4 Then
                     lieferart = "Abholung"
                 End If
                 If CInt(order("orderType")) = 8 Then
                     lieferart = "Zustellung"
                 End If
+                temp = temp.Replace("@deliverycosts", "0")
                 temp = temp.Replace("@delivery", lieferart)
 
                 '--- Products ---
@@ -193,7 +195,6 @@ Public Class AProToLieferservice
 
                 temp = temp.Replace("@subtotal", CStr(order("totalPrice")))
                 temp = temp.Replace("@total", CStr(order("totalPrice")))
-                temp = temp.Replace("@deliverycosts", "0")
                 temp = temp.Replace("@serviceFee", "")
 
                 temp = temp.Replace(Template.COMMENT_NODE, "")

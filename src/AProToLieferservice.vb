@@ -158,7 +158,7 @@ Public Class AProToLieferservice : Implements IConverter
 					Dim notes = CType(order("note"), String)
 
 					' Befüllen der Kundenhinweise "customerremarks"
-					xml = xml.Replace("@customerremarks", CType(order("note"), String))
+					xml = xml.Replace("@customerremarks", CType(order("note"), String)?.Replace("]]>", "]]]]><![CDATA[>"))
 					' Prüfen auf Zahlung "paymentreference" und "paymentmethod"
 					If CBool(order("hasPaymentDetails")) Then
 						xml = xml.Replace("@paymentreference", CType(order("paymentDetails"), String))
@@ -276,7 +276,7 @@ Public Class AProToLieferservice : Implements IConverter
 					End Try
 
 					' Prüfung "takeaway" oder "delivery"
-					Dim lieferoption = (IIf(order("takeaway"), "Zustellung", "Abholung")).ToString()
+					Dim lieferoption = (IIf(order("takeaway"), "Abholung", "Zustellung")).ToString()
 					' Abholung = Takeaway = 4
 					' Zustellung  = delivery = 8
 					If CType(order("orderType"), Integer) = 4 Then
@@ -286,6 +286,7 @@ Public Class AProToLieferservice : Implements IConverter
 						lieferoption = "Zustellung"
 					End If
 
+					xml = xml.Replace("@deliverycosts", "0")
 					xml = xml.Replace("@delivery", lieferoption)
 
 
@@ -335,7 +336,6 @@ Public Class AProToLieferservice : Implements IConverter
 					' Befüllen von "subtotal" und "total"
 					xml = xml.Replace("@subtotal", CType(order("totalPrice"), String))
 					xml = xml.Replace("@total", CType(order("totalPrice"), String))
-					xml = xml.Replace("@deliverycosts", "0")
 					xml = xml.Replace("@serviceFee", "")
 
 					' Entfernen des Comment-Knotens

@@ -22,8 +22,9 @@ Public Class ClassAppSmartToLieferservice
     ''' </summary>
     Public geladeneDataien As List(Of String)
     ''' <summary>
-    ''' Only newly written files are returned. Any exception is logged and the function returns
-    ''' Nothing, so later orders in the same input are dropped.
+    ''' Only newly written files are returned. Any exception is logged and thrown again when
+    ''' throwErros is set, else the function returns Nothing; later orders in the same input are
+    ''' dropped.
     ''' </summary>
     Function Convert(targetFolder As String, inputXMLFilename As String, throwErros As Boolean) As List(Of String) Implements IConverter.Convert
         Try
@@ -49,9 +50,6 @@ Public Class ClassAppSmartToLieferservice
                 ElseIf Not IsInsideFolder(targetFolder, newFile) Then
                     ModuleLog.WriteLog("AppSmart ungueltige Order-ID, Datei liegt ausserhalb von " + targetFolder + ": " + orderRefID)
                 Else
-                    ' The path is marked before the order is built, so if this order throws, it is
-                    ' not retried by this instance.
-                    geladeneDataien.Add(newFile)
                     Dim RemarksCollector As String = ""
                     Dim content As XmlElement = order
                     newContent = newContent.Replace("@restaurantid", "0")
@@ -187,13 +185,13 @@ Public Class ClassAppSmartToLieferservice
                     newContent = newContent.Replace("@deliverycosts", order("deliverycosts").InnerText)
                     ' "@totalDiscount" must be replaced before "@total", or the shorter
                     ' placeholder would overwrite its start.
-                    newContent = newContent.Replace("@totalDiscount", order("orderdiscount").InnerText)
+                    newContent = newContent.Replace("@totalDiscount", orderDiscountEle?.InnerText)
 
                     Dim total = order("orderprice").InnerText
                     Try
                         ' The three values are added, e.g. 20.00 + 2.50 + -3.00 gives 19.5. If
                         ' this throws, the order price text is kept as the total.
-                        total = CDec(ToDecimal(order("orderprice").InnerText) + ToDecimal(order("deliverycosts").InnerText) + ToDecimal(order("orderdiscount").InnerText))
+                        total = CDec(ToDecimal(order("orderprice").InnerText) + ToDecimal(order("deliverycosts").InnerText) + ToDecimal(orderDiscountEle?.InnerText)).ToString(CultureInfo.InvariantCulture)
                     Catch ex As Exception
                         'gesamt nehmen
                     End Try
@@ -210,7 +208,8 @@ Public Class ClassAppSmartToLieferservice
                     newContent = newContent.Replace("@customerremarks", RemarksCollector)
 
                     ' An existing file is kept and not returned, but the order still counts as
-                    ' loaded.
+                    ' loaded. The path is marked only once the order is built, so an order that
+                    ' throws is tried again by a later Convert.
                     If Not File.Exists(newFile) Then
                         ModuleLog.WriteLog("AppSmart Create File " + newFile)
                         File.WriteAllText(newFile, newContent)
@@ -218,12 +217,14 @@ Public Class ClassAppSmartToLieferservice
                     Else
                         ModuleLog.WriteLog("File exists " + newFile)
                     End If
+                    geladeneDataien.Add(newFile)
                 End If
             Next
             Return createdFiles
         Catch e As Exception
             ModuleLog.WriteLog("AppSmart Fehler beim lesen der Datei " + e.Message)
             ModuleLog.WriteLog("AppSmart " + e.StackTrace)
+            If throwErros Then Throw
         End Try
     End Function
 

@@ -38,8 +38,6 @@ Public Class ClassAppSmartToLieferservice
 
                 If geladeneDataien.Contains(outFileName) Then
                     Continue For
-                Else
-                    geladeneDataien.Add(outFileName)
                 End If
 
 
@@ -166,11 +164,11 @@ Public Class ClassAppSmartToLieferservice
                 tmplateService = tmplateService.Replace("@products", ProducsList.ToString())
                 tmplateService = tmplateService.Replace("@subtotal", order.Item("orderprice").InnerText)
                 tmplateService = tmplateService.Replace("@deliverycosts", order.Item("deliverycosts").InnerText)
-                tmplateService = tmplateService.Replace("@totalDiscount", order.Item("orderdiscount").InnerText)
+                tmplateService = tmplateService.Replace("@totalDiscount", orderdiscount?.InnerText)
 
                 Dim sum = order.Item("orderprice").InnerText
                 Try
-                    sum = (ToDecimal(order.Item("orderprice").InnerText) + ToDecimal(order.Item("deliverycosts").InnerText) + ToDecimal(order.Item("orderdiscount").InnerText)).ToString()
+                    sum = (ToDecimal(order.Item("orderprice").InnerText) + ToDecimal(order.Item("deliverycosts").InnerText) + ToDecimal(orderdiscount?.InnerText)).ToString(CultureInfo.InvariantCulture)
                 Catch ex As Exception
 
                 End Try
@@ -190,12 +188,14 @@ Public Class ClassAppSmartToLieferservice
                 Else
                     ModuleLog.WriteLog("File exists " & outFileName)
                 End If
+                geladeneDataien.Add(outFileName)
 
             Next
             Return generierteDateien
         Catch ex As Exception
             ModuleLog.WriteLog("AppSmart Fehler beim lesen der Datei " & ex.Message)
             ModuleLog.WriteLog("AppSmart " & ex.StackTrace)
+            If throwErros Then Throw
         End Try
 
         Return Nothing

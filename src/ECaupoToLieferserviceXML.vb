@@ -195,8 +195,10 @@ Public Class ECaupoToLieferserviceXML
         Catch ex As Exception
             WriteLog("ecaupo Fehler beim Lesen der Datei " & ex.Message)
             WriteLog("ecaupo " & ex.StackTrace)
+            If throwErros Then Throw
         End Try
-        ' Errors are only logged; the list holds the files written before any failure.
+        ' Errors are logged and, with throwErros, thrown again; else the list holds the files
+        ' written before the failure.
         Return result
     End Function
 

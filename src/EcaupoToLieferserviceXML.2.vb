@@ -15,7 +15,7 @@ Public Class ECaupoToLieferserviceXML
 
     ''' <summary>
     ''' Returns only files written by this call. Any exception ends the whole batch; it is logged
-    ''' and the files written so far are returned.
+    ''' and thrown again when throwErros is set, else the files written so far are returned.
     ''' </summary>
     Public Function Convert(targetFolder As String, inputJSONFilename As String, throwErros As Boolean) As List(Of String) Implements IConverter.Convert
         Dim rueckgabedateien = New List(Of String)
@@ -206,6 +206,7 @@ Public Class ECaupoToLieferserviceXML
         Catch ex As Exception
             ModuleLog.WriteLog("ecaupo Fehler beim Lesen der Datei " & ex.Message)
             ModuleLog.WriteLog("ecaupo " & ex.StackTrace)
+            If throwErros Then Throw
         End Try
 
         Return rueckgabedateien

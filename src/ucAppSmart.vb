@@ -236,7 +236,7 @@ Public Class ucAppSmart
                 Dim ordersFile = Await client.GetOrderAsFileAsync("<order")
                 If ordersFile IsNot Nothing Then
                     ' The converter writes one xml per order into the import folder, where
-                    ' FileImportCheck picks it up. It returns Nothing after an error.
+                    ' FileImportCheck picks it up. With True it throws after an error.
                     Dim orders = converter.Convert(Me.settings.Read("appsmart_in"), ordersFile, True)
                     If orders IsNot Nothing AndAlso orders.Count > 0 Then
                         LabelLastCheck.Text = CStr(orders.Count) + " order(s) konvertiert."

@@ -149,7 +149,7 @@ Public Class ucECaupo
                                 ModuleMessages.HandleAppError(ex, Nothing, False)
                             End Try
                         End If
-                        Return
+                        Exit For
                     Next
                 End If
 

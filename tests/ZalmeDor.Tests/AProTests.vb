@@ -27,12 +27,12 @@ Public Class AProTests
             "{'orderID':'@id','locationName':'Pizzeria Test','metaData':{'appDetails':{'appName':'APro App'}},'note':'NICHT BEZAHLT, bitte klingeln',
               'hasPaymentDetails':false,'hasNickname':false,'telephone':'0664 1234567',
               'address':{'Company':'','FirstName':'Anna','LastName':'Berger','PhoneNo':'0664 1234567','Street':'Graben','LocationInfo':'12','Zip':'1010','City':'Wien','name':'Innere Stadt'},
-              'dateTime':1774026300000,'preOrderTime':0,'takeaway':true,'orderType':8,
+              'dateTime':1774026300000,'preOrderTime':0,'takeaway':false,'orderType':8,
               'entries':[{'productID':'101','amount':2,'productName':'Pizza Diavola','note':'','price':'9.50',
                           'features':[{'id':'f1','feature':'Extra','value':'Oliven','price':'1.00'}]}],'totalPrice':'21.00'}",
             "{'orderID':'@id','locationName':'Pizzeria Test','metaData':{'appDetails':{'appName':'APro App'}},'note':'BEREITS BEZAHLT',
               'hasPaymentDetails':false,'hasNickname':true,'nickname':'Karli','telephone':'0676 7654321','address':{},'formattedAddress':'Herrengasse 3\r8010 Graz',
-              'dateTime':1774094400000,'preOrderTime':1774103400000,'takeaway':false,'orderType':4,
+              'dateTime':1774094400000,'preOrderTime':1774103400000,'takeaway':true,'orderType':4,
               'entries':[{'productID':'205','amount':1,'productName':'Lasagne','note':' (ohne Zwiebel)','price':'9.90'}],'totalPrice':'9.90'}")
         Return json.Replace("'", """").Replace("@id", id)
     End Function
@@ -92,6 +92,19 @@ Public Class AProTests
         Assert.Equal("apro|2026-03-21 12:00:00|Abholung|21.03.2026 12:30:00|1|9.9000", Vorgang(pickup, "System, Datum, TransportMethode, Zustellzeit, Bezahlt, SummeBrutto"))
         Assert.Equal("Lasagne (ohne Zwiebel)", Artikel(pickup))
         Assert.Equal("Karli", Scalar("SELECT a.Name FROM buchVorgang v JOIN ofAdressen a ON a.IDNR = v.KundNr WHERE v.Woher = @p0", pickup))
+    End Sub
+
+    <Fact>
+    Public Sub ATakeawayOfAnotherOrderTypeIsBookedAsPickupAndItsFileKeepsTheDeliveryCosts()
+        Dim form = StartProgram()
+        Dim id = "3" & RunId
+        PutOrder("apro", id & ".json", Order(id, False).Replace("""orderType"":4", """orderType"":0"))
+
+        Ui(Sub() form.FileImportChecks())
+
+        Assert.True(WaitFor(Function() Xmls(folderIn, "ok") = 1))
+        Assert.Equal("Abholung", Vorgang("apro:orderid:" & id, "TransportMethode"))
+        Assert.Contains("<deliverycosts>0</deliverycosts>", File.ReadAllText(folderIn.Replace("\", "/").Replace("/in", "/ok/") & id & ".xml"))
     End Sub
 
     <Fact>

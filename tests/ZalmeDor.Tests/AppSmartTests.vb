@@ -115,6 +115,35 @@ Public Class AppSmartTests
     End Sub
 
     <Fact>
+    Public Sub AnOrderWithoutDiscountIsBookedWithItsDeliveryCostsItsFileHasTheTotalWithADot()
+        Dim form = StartProgram()
+        Dim id = "N" & RunId
+        PutOrder("appsmart", id & ".xml", Order(id, True).Replace("<orderdiscount>-2.00</orderdiscount>", ""))
+
+        Click(form.UcAppSmart1.ButtonTestDownload)
+
+        Assert.True(WaitFor(Function() Xmls(folderIn, "in") = 1))
+        Assert.Contains("<total>24.7</total>", File.ReadAllText(folderIn.Replace("\", "/") & "/" & id & ".xml"))
+        BookAll(form, folderIn, 1)
+        Assert.Equal("24.7000", Vorgang("appsmart:orderid:" & id, "SummeBrutto"))
+    End Sub
+
+    <Fact>
+    Public Sub AnOrderThatCannotBeConvertedShowsTheErrorAndIsConvertedWhenServedAgainWhole()
+        Dim form = StartProgram()
+        Dim id = "F" & RunId
+        PutOrder("appsmart", id & ".xml", Order(id, False).Replace("<companyname>Büro Huber</companyname>", ""))
+
+        Click(form.UcAppSmart1.ButtonTestDownload)
+
+        Assert.True(WaitFor(Function() form.UcAppSmart1.LabelLastCheck.Text.StartsWith("Fehler ")))
+        Assert.Equal(0, Xmls(folderIn, "in"))
+        PutOrder("appsmart", id & ".xml", Order(id, False))
+        Click(form.UcAppSmart1.ButtonTestDownload)
+        Assert.True(WaitFor(Function() Xmls(folderIn, "in") = 1))
+    End Sub
+
+    <Fact>
     Public Sub InfoWithMinutesIsSentWithTheApiKeyAndStoredAStatusSendsNothing()
         Dim form = StartProgram()
         Dim id = PollAndBook(form)(0)

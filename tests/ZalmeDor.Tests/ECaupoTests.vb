@@ -100,6 +100,27 @@ Public Class ECaupoTests
     End Sub
 
     <Fact>
+    Public Sub AnOrderThatCannotBeConvertedShowsTheErrorTheFileCheckThenBooksOneFileAndShowsItsTime()
+        Dim form = StartProgram()
+        Dim uc = form.UcECaupo1
+        Dim ids = {"1" & RunId, "2" & RunId, "3" & RunId}
+        PutOrder("ecaupo", ids(0) & ".json", Order(ids(0), True))
+        PutOrder("ecaupo", ids(1) & ".json", Order(ids(1), False))
+        Dim noCustomer = Newtonsoft.Json.Linq.JObject.Parse(Order(ids(2), False))
+        noCustomer.Remove("Customer")
+        PutOrder("ecaupo", ids(2) & ".json", noCustomer.ToString())
+
+        Click(uc.ButtonTestDownload)
+
+        Assert.True(WaitFor(Function() uc.LabelLastCheck.Text.StartsWith("Fehler ")))
+        Assert.Equal(2, Xmls(folderIn, "in"))
+        Assert.StartsWith("File Prüfung um ", Ui(Function()
+                                                    uc.FileImportCheck()
+                                                    Return uc.LabelLastCheck.Text
+                                                End Function))
+    End Sub
+
+    <Fact>
     Public Sub InfoWithMinutesSendsTheTrackingStatusAndIsStoredAStatusSendsNothing()
         Dim form = StartProgram()
         Dim id = PollAndBook(form)(0)
