@@ -91,7 +91,7 @@ Public Class ConvertVorgangToNinjaOrder
 
         Dim loc = New JObject
         j.Add("dropoff_location", loc)
-        loc.Add("instructions", "Zahlungsmethode:" & vorgang.ZahlungsMethode)
+        loc.Add("instructions", "Zahlungsmethode:" & If(vorgang.IsZahlungsMethodeNull(), "", vorgang.ZahlungsMethode))
         ' items_total is left out entirely when SummeBrutto is null.
         If Not vorgang.IsSummeBruttoNull() Then
             j.Add("items_total", vorgang.SummeBrutto)
@@ -118,12 +118,12 @@ Public Class ConvertVorgangToNinjaOrder
             custom_headers.Add("status", vorgang.Status)
         End If
 
-        ' Now applies only when Zustellzeit is null.
+        ' Now applies when Zustellzeit is null or no date, e.g. "sofort".
         Dim reqtime = Now
         If Not vorgang.IsZustellzeitNull() Then
             Dim zustellzeit As String = vorgang.Zustellzeit
             If zustellzeit IsNot Nothing Then
-                DateTime.TryParse(zustellzeit, reqtime)
+                If Not DateTime.TryParse(zustellzeit, reqtime) Then reqtime = Now
             End If
         End If
 

@@ -107,7 +107,12 @@ Public Class ExtractVorgangBradaVik
 			sb.AppendLine(system & "-> ERROR:" & e)
 			sb.AppendLine(system & "-> ERROR:" & ex.Message)
 			sb.AppendLine(system & "-> ERROR:" & ex.StackTrace)
-			sb.AppendLine(system & "-> ERROR:" & File.ReadAllText(filename))
+			' A missing or locked file must not stop the mail and the move to "nok" below.
+			Try
+				sb.AppendLine(system & "-> ERROR:" & File.ReadAllText(filename))
+			Catch eRead As Exception
+				sb.AppendLine(system & "-> ERROR:" & eRead.Message)
+			End Try
 			If ex.InnerException IsNot Nothing Then
 				sb.AppendLine(system & "-> ERROR:" & ex.InnerException.Message)
 				sb.AppendLine(system & "-> ERROR:" & ex.InnerException.StackTrace)
@@ -124,7 +129,10 @@ Public Class ExtractVorgangBradaVik
 			End Try
 			Try
 				WriteLog(system & "-> NOK " & filename)
-				File.Move(filename, filename.Replace("\in\", "\nok\"))
+				Dim filenok2 As String = filename.Replace("\in\", "\nok\")
+				' An older file of the same name in "nok" is replaced, as in "ok".
+				If File.Exists(filename) AndAlso File.Exists(filenok2) Then File.Delete(filenok2)
+				File.Move(filename, filenok2)
 				File.Delete(filename)
 			Catch e1 As Exception
 				WriteLog(system & "-> ERROR:" & e1.Message)
@@ -151,12 +159,12 @@ Public Class ExtractVorgangBradaVik
 	Private Sub CreateSourceMoveDirectories(ByVal path As String)
 		' Mono gives the folder with "/", so it is turned back into the program's "\".
 		Dim dir As String = IO.Path.GetDirectoryName(path).Replace("/", "\")
-		' E.g. "C:\data\in" gives "C:\data\ok" and "C:\data\nok".
-		Dim dirOk As String = dir.Replace("\in", "\ok")
+		' The same rule as the moves, e.g. "C:\inbox\in" gives "C:\inbox\ok\" and "C:\inbox\nok\".
+		Dim dirOk As String = (dir & "\").Replace("\in\", "\ok\")
 		If (Not (Directory.Exists(dirOk))) Then
 			Directory.CreateDirectory(dirOk)
 		End If
-		Dim dirNok As String = dir.Replace("\in", "\nok")
+		Dim dirNok As String = (dir & "\").Replace("\in\", "\nok\")
 		If (Not (Directory.Exists(dirNok))) Then
 			Directory.CreateDirectory(dirNok)
 		End If

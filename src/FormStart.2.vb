@@ -34,13 +34,14 @@ Public Class FormStart
                 Catch exEigenschaft As Exception
                 End Try
                 myPopUp = IntraSell_Net_Base.PopUp.ShowPopUp(woher, vorgang.Woher, vorgang.Typ, CStr(vorgang.Nummer), vorgang.TransportMethode & " " & zustellzeit, icon)
-                ' Removed only after ShowPopUp returns. If it throws, the order stays first in the
-                ' list and is retried on the next tick.
+                ' Removed once ShowPopUp returns. If anything above throws, the order is dropped below.
                 ListPopUps.RemoveAt(0)
             End If
         Catch ex As Exception
             LabelLastUIUpdate.Text = ex.Message
             LabelLastUIUpdate.ForeColor = Color.Red
+            ' An order that cannot be shown is dropped, so it does not block the orders after it.
+            If ListPopUps.Count > 0 Then ListPopUps.RemoveAt(0)
         End Try
     End Sub
 

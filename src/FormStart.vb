@@ -22,6 +22,10 @@ Public Class FormStart
     Public ListErrors As New List(Of String)
     Dim settings As New ClassSettings
     Dim ListPlugins As New List(Of InterfaceSchnittstelle)
+    ' Takeaway instances 2 to 4 have no designer tab; they are made once, as the designer's are.
+    Dim UcTakeaway_POSAPI2 As New ucTakeaway_POSAPI With {.InstanzNr = "2"}
+    Dim UcTakeaway_POSAPI3 As New ucTakeaway_POSAPI With {.InstanzNr = "3"}
+    Dim UcTakeaway_POSAPI4 As New ucTakeaway_POSAPI With {.InstanzNr = "4"}
     Dim UserInteraction As New ZalmeDor.IntraSellCommandListener
 
 
@@ -146,19 +150,13 @@ Public Class FormStart
         LadePlugin(UcLieferservice_POSAPI3, TabPageLieferservicePOSAPI3)
         LadePlugin(UcTakeaway_POSAPI1, TabPageTakeaway1)
 
-        ' Instances 2 to 4 have no designer tab and are created anew on every call. Instance 1 is
-        ' the designer control with InstanzNr "".
-        Dim plugin As ucTakeaway_POSAPI = New ucTakeaway_POSAPI
-        plugin.InstanzNr = "2"
-        LadePlugin(plugin, Nothing)
+        ' Instances 2 to 4 have no designer tab; their tab is the one LadePlugin or AktiviertChanged
+        ' made for them (their parent), if any. Instance 1 is the designer control with InstanzNr "".
+        LadePlugin(UcTakeaway_POSAPI2, UcTakeaway_POSAPI2.Parent)
 
-        plugin = New ucTakeaway_POSAPI
-        plugin.InstanzNr = "3"
-        LadePlugin(plugin, Nothing)
+        LadePlugin(UcTakeaway_POSAPI3, UcTakeaway_POSAPI3.Parent)
 
-        plugin = New ucTakeaway_POSAPI
-        plugin.InstanzNr = "4"
-        LadePlugin(plugin, Nothing)
+        LadePlugin(UcTakeaway_POSAPI4, UcTakeaway_POSAPI4.Parent)
 
         LadePlugin(UcDeliveryHeroPOSPlugin1, TabPageDeliveryHeroPOSPlugin)
         LadePlugin(UcVIP1, TabPageVIP)
@@ -293,13 +291,15 @@ Public Class FormStart
                 Catch ex As Exception
                 End Try
                 IntraSell_Net_Base.PopUp.ShowPopUp(qsystem, vorgang.Woher, vorgang.Typ, vorgang.Nummer, vorgang.TransportMethode & " " & zustellzeit, bmp)
-                ' The entry is removed only after ShowPopUp returns. If anything above throws, the
-                ' same head entry is retried on the next tick.
+                ' The entry is removed once ShowPopUp returns. If anything above throws, the head
+                ' entry is dropped below.
                 Me.ListPopUps.RemoveAt(0)
             End If
         Catch ex As Exception
             LabelLastUIUpdate.Text = ex.Message
             LabelLastUIUpdate.ForeColor = Color.Red
+            ' An entry that cannot be shown is dropped, so it does not block the orders after it.
+            If Me.ListPopUps.Count > 0 Then Me.ListPopUps.RemoveAt(0)
         End Try
     End Sub
 

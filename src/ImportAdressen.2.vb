@@ -83,7 +83,7 @@ Module ImportAdressen
             newrow.Status = "Neu"
             newrow.IDNR = AdressId
             ' Left truncates each value to its column width.
-            newrow.Firma = Left(customer("customerbusinessname"), 255)
+            newrow.Firma = Left(customer("customerbusinessname").ToString, 255)
             newrow.Name = Left(customer("lastname"), 50)
             newrow.Vorname = Left(customer("firstname"), 50)
             newrow.Tel = Left(StripTel(customer("customertelephone")), 50)
@@ -121,8 +121,9 @@ Module ImportAdressen
                 dsA._ofadressen_settings.Rows.Add(rowsettings)
             Else
                 ' No row is added in this case, so the updates below write nothing for this
-                ' customer.
+                ' customer and no customer is returned.
                 Log("customer with lastanme " & customer("lastname") & " has no address! Cancel import in IntraSell.")
+                AdressId = 0
             End If
         Else
             Log(("won't update, customer exists " & customer("lastname") & " " & customer("customertelephone")))

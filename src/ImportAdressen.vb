@@ -88,6 +88,8 @@ Public Module ImportAdressen
 
             Else
                 Call ModuleLog.WriteLog(String.Format("Customer {0} has no delivery address! Skipping import.", GetSafeString(customer, "lastname")))
+                ' No customer was written, so none is returned.
+                idnr = 0
             End If
         Else
             Call ModuleLog.WriteLog(String.Format("Customer already exists: {0} {1}", GetSafeString(customer, "lastname"), GetSafeString(customer, "customertelephone")))

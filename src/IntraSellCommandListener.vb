@@ -30,9 +30,11 @@ Public Class IntraSellCommandListener
 
     ''' <summary>
     ''' The flag is Shared, so only the first successful Init in the process subscribes. Init on
-    ''' any later instance returns at once without adding its handler.
+    ''' any later instance returns at once without adding its handler, until the subscribed
+    ''' instance is disposed.
     ''' </summary>
     Private Shared _initDone As Boolean = False
+    Private _subscribed As Boolean
     Private Shared ReadOnly _lockObject As New Object()
 
     Public Sub Init()
@@ -46,6 +48,7 @@ Public Class IntraSellCommandListener
                 AddHandler ModuleGlobal.CommandRequestEvent, AddressOf CommandRequestHandler
 
                 _initDone = True
+                _subscribed = True
                 ModuleLog.WriteDebug("IntraSellCommandListener initialized successfully")
             Catch ex As Exception
                 ModuleLog.WriteLog($"Failed to initialize IntraSellCommandListener: {ex.Message}")
@@ -256,9 +259,9 @@ Public Class IntraSellCommandListener
                     If Not String.IsNullOrEmpty(response_ninjaS) Then
                         _vorgang.SetVorgangEigenschaft(cmd.Typ, cmd.Nummer, "Send order for delivery response", response_ninjaS)
                     End If
-                    ' The order status is set once the booking call returns, even with an
-                    ' empty reply. It is skipped only if the booking throws.
-                    _vorgang.SetVorgangStatus(cmd.Typ, cmd.Nummer, "ZUGESTELLUNG BEAUFTRAGT")
+                    ' The order status is set once the booking call returns, unless the handler
+                    ' reports a failure ("ERROR..."), so a booking that failed is not shown as made.
+                    If Not $"{response_ninjaS}".StartsWith("ERROR") Then _vorgang.SetVorgangStatus(cmd.Typ, cmd.Nummer, "ZUGESTELLUNG BEAUFTRAGT")
                 Catch ex As Exception
                     ModuleLog.WriteLog($"Error sending order for Ninja delivery: {ex.Message}")
                     ModuleLog.WriteLog(ex)
@@ -279,6 +282,11 @@ Public Class IntraSellCommandListener
                     ' Unsubscribing stops the shared event from calling into this instance
                     ' after disposal.
                     RemoveHandler ModuleGlobal.CommandRequestEvent, AddressOf CommandRequestHandler
+                    ' Only the subscribed listener frees the flag, so a listener made later
+                    ' subscribes again.
+                    SyncLock (_lockObject)
+                        If _subscribed Then _initDone = False
+                    End SyncLock
 
                     For Each handler In _systemHandlers.Values
                         If TypeOf handler Is IDisposable Then
@@ -482,7 +490,7 @@ Public Class ECaupoHandler
 
     Public Function SendOrderStatus(orderID As String, status As String, Optional instanzNr As String = "", Optional vorgangInBearbeitung As VorgangInBearbeitung = Nothing) As String Implements ISystemHandler.SendOrderStatus
         Try
-            Return ECaupoClient.SendOrderStatus(orderID, status, "NEU")
+            Return ECaupoClient.SendOrderStatus(orderID, "0", status)
         Catch ex As Exception
             ModuleLog.WriteLog($"ECaupoHandler.SendOrderStatus error: {ex.Message}")
             Return $"ERROR: {ex.Message}"

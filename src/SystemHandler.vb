@@ -31,8 +31,8 @@ End Class
 Public Class NinjaHandler
     Implements ISystemHandler
 
-    ' Track the last time the API was called to avoid duplicate calls
-    Private lastCall As DateTime = DateTime.MinValue
+    ' Track the last time the API was called for each order to avoid duplicate calls
+    Private lastCall As New Dictionary(Of String, DateTime)
 
     ' Thread-safe lock object
     Private ReadOnly _ninjaLockObject As New Object()
@@ -46,24 +46,25 @@ Public Class NinjaHandler
                 ModuleLog.WriteLog($"NinjaHandler:SendOrderForDelivery {vorgangInBearbeitung}")
 
                 ' Check if we've called recently (within 5 seconds) to avoid duplicates
-                Dim timeSinceLastCall = DateTime.Now.Subtract(lastCall)
-                ' lastCall is per instance, not per order, so any booking within 5 seconds of the
-                ' previous one is skipped, even for another order. Example: calls at 10:00:00 and
-                ' 10:00:03 are 3 s apart, so the second is skipped; a call at 10:00:05 is exactly
-                ' 5 s after and goes through. The first call compares against DateTime.MinValue
-                ' and always passes.
+                Dim last As DateTime
+                lastCall.TryGetValue(cmd.Typ & cmd.Nummer, last)
+                Dim timeSinceLastCall = DateTime.Now.Subtract(last)
+                ' lastCall is per order, so only a booking of the same order within 5 seconds is
+                ' skipped. Example: calls for AU15 at 10:00:00 and 10:00:03 are 3 s apart, so the
+                ' second is skipped; a call at 10:00:05 is exactly 5 s after and goes through. The
+                ' first call of an order compares against DateTime.MinValue and always passes.
                 If timeSinceLastCall.TotalSeconds < 5 Then
                     ModuleLog.WriteLog("NinjaHandler:SendOrderForDelivery skipped - duplicate request within 5 seconds")
                     Return "SKIPPED_DUPLICATE_REQUEST"
                 End If
 
                 ' Update the last call timestamp
-                lastCall = DateTime.Now
+                lastCall(cmd.Typ & cmd.Nummer) = DateTime.Now
 
                 ' Create the delivery client and process the request
                 Dim client As New NinjaClient
                 ' lastCall is already set here, so an empty, failed or throwing call still blocks
-                ' a retry for 5 seconds.
+                ' a retry of this order for 5 seconds.
                 Dim response As String = client.SendOrderForDelivery(cmd, vorgangInBearbeitung)
 
                 ' Handle empty response

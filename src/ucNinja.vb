@@ -45,6 +45,8 @@ Public Class ucNinja
         If isEnabled Then
             Dim ninja_restaurant_id As String = settings.Read("Ninja_restaurant_id")
             UcMqttSubscriberZustellungen1.Konfiguriere("IntraSell_API", ninja_restaurant_id, $"{ninja_restaurant_id}/delivery/confirm")
+            ' Lade runs again on every save; one handler, one status and pop-up per message.
+            RemoveHandler UcMqttSubscriberZustellungen1.NewCommandDetected, AddressOf NewCommandDetected
             AddHandler UcMqttSubscriberZustellungen1.NewCommandDetected, AddressOf NewCommandDetected
         end if
 

@@ -52,6 +52,35 @@ Public Class CommandTests
     End Sub
 
     <Fact>
+    Public Sub TwoOrdersWithinFiveSecondsBothGetACourierWithoutPaymentMethodOrWithTimeSofort()
+        Dim restaurant = "r" & Now.Ticks
+        Settings.Write("Ninja_restaurant_id", restaurant)
+        Dim first = BookOrder("VIP")
+        Dim second = BookOrder("VIP")
+        Scalar("UPDATE buchVorgang SET ZahlungsMethode = NULL WHERE Typ = 'AU' AND Nummer = @p0", first)
+        Scalar("UPDATE buchVorgang SET Zustellzeit = 'sofort' WHERE Typ = 'AU' AND Nummer = @p0", second)
+
+        Command(Status(first, "WIRD ZUGESTELLT"))
+        Command(Status(second, "WIRD ZUGESTELLT"))
+        CloseWindows(Of Achtung)()
+
+        Dim booking = Function(n As Integer) JObjectFile(Path.Combine(ninjaData, "bookings", Uri.EscapeDataString($"ninja:{restaurant}:AU{n}") & ".json"))
+        Assert.Equal("Zahlungsmethode:", CStr(booking(first)("dropoff_location")("instructions")))
+        Assert.InRange(CDate(booking(second)("dropoff_location")("required_at")), DateTime.UtcNow.AddMinutes(-1), DateTime.UtcNow)
+    End Sub
+
+    <Fact>
+    Public Sub CourierBookingThatFailsIsRecordedAndTheStatusStays()
+        Settings.Write("Ninja_api_url", "http://localhost:9/api/v1/talsavik/webhook/order")
+        Dim nummer = BookOrder("VIP")
+
+        Command(Status(nummer, "WIRD ZUGESTELLT"))
+
+        Assert.StartsWith("ERROR: ", CStr(Eigenschaft(nummer, "Send order for delivery response")))
+        Assert.Equal("Neu", Scalar("SELECT Status FROM buchVorgang WHERE Typ = 'AU' AND Nummer = @p0", nummer))
+    End Sub
+
+    <Fact>
     Public Sub CommandsForUnparsableOriginOrSystemWithoutHandlerAreOnlyRecorded()
         Dim unparsable = BookOrder("VIP")
         Scalar("UPDATE buchVorgang SET Woher = 'weborder' WHERE Typ = 'AU' AND Nummer = @p0", unparsable)

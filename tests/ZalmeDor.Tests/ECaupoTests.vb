@@ -114,5 +114,6 @@ Public Class ECaupoTests
                      Received("ecaupo", since))
         Assert.Equal($"SendOrderStatus OK. Response: {{""OrderID"":""{id}"",""OrderStatus"":""0""}}", Eigenschaft(n, "Send order info ecaupo"))
         Assert.Null(Eigenschaft(n, "Send order status ecaupo"))
+        Assert.Contains($"SendOrderStatus orderID: {id} Info: 0 Status: KUECHE", File.ReadAllText("zalmedor.log"))
     End Sub
 End Class

@@ -122,6 +122,24 @@ Public Class ImportTests
     End Sub
 
     <Fact>
+    Public Sub OrderThatCannotBeShownDoesNotHoldUpThePopUpsAfterIt()
+        Ui(Sub()
+               Dim t As New dsVorgang.buchvorgangDataTable
+               For Each n In {903, 904}
+                   Dim row = t.NewTypedRow()
+                   row.Typ = "AU"
+                   row.Nummer = n
+                   row.Woher = "VIP:orderid:" & n
+                   If n = 904 Then row.TransportMethode = "Zustellung"
+                   form.ListPopUps.Add(New ExternalOrder With {.intraSellOrder = row, .interfaceSchnittstelle = form.UcVIP1, .system = "VIP"})
+               Next
+           End Sub)
+
+        Assert.True(WaitFor(Function() OpenForms(Of PopUp).Any(Function(p) p.Label.Text.StartsWith("AU 904"))))
+        Assert.Equal(0, Ui(Function() form.ListPopUps.Count))
+    End Sub
+
+    <Fact>
     Public Sub FileThatCannotBeBookedGoesToNokWithErrorDialogAndMails()
         Dim name = "err" & Now.Ticks
         WriteOrder(folderIn, name, OrderXml(total:="n/a"))
@@ -136,6 +154,31 @@ Public Class ImportTests
         Dim dialogMail = Mails(name).Single(Function(m) m.Contains(" Import Fehler" & vbLf))
         Assert.Contains("EmailAdresseEmpfaenger: errors@errorreports.example", dialogMail)
         Assert.Contains("<total>n/a</total>", Mails(name).Single(Function(m) m <> dialogMail))
+    End Sub
+
+    <Fact>
+    Public Sub FileFailingAgainReplacesItsCopyInNokAndAFileGoneIsStillReported()
+        Dim name = "err" & Now.Ticks
+        WriteOrder(NewFolder("direkt", "nok"), name, OrderXml(lastname:="Alt", total:="n/a"))
+        WriteOrder(direkt, name, OrderXml(lastname:="Neu", total:="n/a"))
+
+        Ui(Sub() Call New ExtractVorgangBradaVik().LoadFile(direkt & "\" & name & ".xml", "VIP", form.UcVIP1, False))
+        Ui(Sub() Call New ExtractVorgangBradaVik().LoadFile(direkt & "\gone" & name & ".xml", "VIP", form.UcVIP1, False))
+
+        Assert.False(File.Exists(FileIn(direkt, name)))
+        Assert.Contains("Neu", File.ReadAllText(FileIn(direkt, name, "nok")))
+        Assert.True(WaitFor(Function() Mails("gone" & name).Any()))
+    End Sub
+
+    <Fact>
+    Public Sub FileUnderAFolderStartingWithInGoesToTheOkBesideIn()
+        Dim folder = NewFolder("inbox", "in")
+        WriteOrder(folder, "1009", OrderXml())
+
+        Ui(Sub() Call New ExtractVorgangBradaVik().LoadFile(folder & "\1009.xml", "VIP", form.UcVIP1, False))
+
+        Assert.True(File.Exists(Path.Combine(Root, "inbox", "ok", "1009.xml")))
+        Assert.False(File.Exists(FileIn(folder, "1009")))
     End Sub
 
     <Fact>

@@ -99,6 +99,22 @@ Public Class TakeawayTests
     End Sub
 
     <Fact>
+    Public Sub SwitchingAnInstanceOnAndOffInTheOverviewKeepsOneTabPerActiveInstance()
+        Configure("2")
+        Dim form = StartProgram()
+        Dim ta2 = Plugin(form, "2")
+        Dim view3 = Function() Ui(Function() form.UcSchnittstellenÜbersicht1.FlowLayoutPanel1.Controls.OfType(Of UcPluginView).Where(Function(v) v.GroupBox1.Text.StartsWith("Takeaway")).ElementAt(2))
+
+        Click(view3().CheckBoxAktivieren)
+        Assert.Same(ta2, Plugin(form, "2"))
+        Plugin(form, "3")
+        Click(view3().CheckBoxAktivieren)
+
+        Assert.Same(ta2, Plugin(form, "2"))
+        Assert.Empty(Ui(Function() form.TabControlPlugins.TabPages.Cast(Of TabPage).SelectMany(Function(t) t.Controls.OfType(Of ucTakeaway_POSAPI)).Where(Function(p) p.InstanzNr = "3").ToList()))
+    End Sub
+
+    <Fact>
     Public Sub LoginAndLogoutButtonsSetTheRestaurantsStateAtTheRelay()
         Configure("2")
         Dim form = StartProgram()
