@@ -24,7 +24,7 @@ Public Class DeinRestaurantClient
         Dim client As WebClient = GetDeinRestaurantClient()
         client.Headers.Add("Content-Type", "application/x-www-form-urlencoded")
         Dim result() As Byte = client.UploadValues(url, "POST", parameters)
-        Return Encoding.ASCII.GetString(result)
+        Return Encoding.UTF8.GetString(result)
     End Function
     'Downloaded orderliste (alle aktiven Bestellungen)
     Public Function DownloadOrdersAsJson() As String
@@ -127,7 +127,7 @@ Public Class DeinRestaurantJson2LieferserviceXML
         Dim result As New List(Of String)
         Try
             Dim rawJSONData As String = File.ReadAllText(inputJSONFile)
-            If rawJSONData.Contains("data") Then
+            If CType(JsonConvert.DeserializeObject(rawJSONData), JObject).ContainsKey("data") Then
                 Dim jObject As JObject = JsonConvert.DeserializeObject(rawJSONData)
                 Dim orders As JToken = jObject("data")
                 For Each order As JObject In orders
@@ -169,7 +169,7 @@ Public Class DeinRestaurantJson2LieferserviceXML
             template = template.Replace("@paymentmethod", MapPaymentMethod(order("payment_method")))
             template = template.Replace("@paysexact", "true")
             template = template.Replace("@alternativeamount", "0")
-            template = template.Replace("@electronicallypaid", (CStr(order("payment_method")) <> "COD").ToString)
+            template = template.Replace("@electronicallypaid", (CStr(order("payment_method")).ToLower <> "cod").ToString)
             template = template.Replace("@customerbusinessname", "")
             template = template.Replace("@customername", CStr(order("username")))
             template = template.Replace("@firstname", "")
@@ -243,7 +243,7 @@ Public Class DeinRestaurantJson2LieferserviceXML
             template = template.Replace("@total", CStr(order("final_total")))
             Dim deliveryTime As DateTime = Now
             Try
-                If Not FunctionsDB.IsNull(order("delivery_time")) Then
+                If order("is_self_pick_up").ToString <> "0" OrElse Not FunctionsDB.IsNull(order("delivery_time")) Then
                     If order("is_self_pick_up").ToString <> "0" Then
                         deliveryTime = order("self_pickup_time")
                     Else

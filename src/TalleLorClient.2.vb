@@ -28,7 +28,7 @@ Public Class TalleLorClient
         mrpClient.Headers.Add("Content-Type",
                               "application/x-www-form-urlencoded")
         Dim response_data As Byte() = mrpClient.UploadValues(url, "POST", parameters)
-        Dim out As String = Encoding.ASCII.GetString(response_data)
+        Dim out As String = Encoding.UTF8.GetString(response_data)
 
         Return out
     End Function

@@ -29,7 +29,7 @@ Public Class TalleLorClient
         wc.Headers.Add("Content-Type", "application/x-www-form-urlencoded")
 
         Dim response = wc.UploadValues(url, "POST", parameters)
-        Return Encoding.ASCII.GetString(response)
+        Return Encoding.UTF8.GetString(response)
     End Function
 
     Public Function DownloadOrdersAsJson() As String

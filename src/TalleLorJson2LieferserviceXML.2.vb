@@ -11,7 +11,7 @@ Public Class TalleLorJson2LieferserviceXML
         Dim files As New List(Of String)
         Try
             Dim json As String = IO.File.ReadAllText(inputJSONFile)
-            If (json.Contains("data")) Then
+            If (CType(Newtonsoft.Json.JsonConvert.DeserializeObject(json), JObject).ContainsKey("data")) Then
                 '' wenn es data enthält muss es ein container darunter sitzen
                 Dim jsonOjb As JObject = Newtonsoft.Json.JsonConvert.DeserializeObject(json)
                 Dim jArray As JToken = jsonOjb("data")
@@ -54,7 +54,7 @@ Public Class TalleLorJson2LieferserviceXML
                 '' order_status=Online habe ich bisher nicht gesehen
                 content = content.Replace("@paysexact", "true")
                 content = content.Replace("@alternativeamount", 0)
-                content = content.Replace("@electronicallypaid", order("payment_method") <> "COD")
+                content = content.Replace("@electronicallypaid", CStr(order("payment_method")).ToLower <> "cod")
 
                 '        <customer>
                 content = content.Replace("@customerbusinessname", "")
@@ -127,7 +127,7 @@ Public Class TalleLorJson2LieferserviceXML
                 '' zeit
                 Dim deliverytime = DateTime.Now
                 Try
-                    If Not FunctionsDB.IsNull(order("delivery_time")) Then
+                    If order("is_self_pick_up").ToString <> "0" OrElse Not FunctionsDB.IsNull(order("delivery_time")) Then
                         If order("is_self_pick_up").ToString <> "0" Then
                             deliverytime = order("self_pickup_time")
                         Else

@@ -21,7 +21,7 @@ Public Class TalleLorJson2LieferserviceXML
             Dim jsonData As String = File.ReadAllText(inputJSONFile)
 
             ' Enthält die Datei ein Datenfeld?
-            If jsonData.Contains("data") Then
+            If CType(JsonConvert.DeserializeObject(jsonData), JObject).ContainsKey("data") Then
                 Dim tmp = CType(JsonConvert.DeserializeObject(jsonData), JObject)
 
                 Dim orders = tmp("data")
@@ -79,7 +79,7 @@ Public Class TalleLorJson2LieferserviceXML
                 template = template.Replace("@paymentmethod", MapPaymentMethod(order("payment_method")))
                 template = template.Replace("@paysexact", "true")
                 template = template.Replace("@alternativeamount", "0")
-                template = template.Replace("@electronicallypaid", (order("payment_method") <> "COD").ToString)
+                template = template.Replace("@electronicallypaid", (CStr(order("payment_method")).ToLower <> "cod").ToString)
 
                 ' Kunde
                 template = template.Replace("@customerbusinessname", "")
@@ -155,7 +155,7 @@ Public Class TalleLorJson2LieferserviceXML
 
                 Dim deliveryTime As DateTime = DateTime.Now
                 Try
-                    If Not FunctionsDB.IsNull(order("delivery_time")) Then
+                    If order("is_self_pick_up").ToString <> "0" OrElse Not FunctionsDB.IsNull(order("delivery_time")) Then
 
                         If order("is_self_pick_up").ToString <> "0" Then
                             deliveryTime = order("self_pickup_time")

@@ -160,6 +160,7 @@ Public Class ucDeinRestaurant
             FunctionsVars.SetVarValueBool("Online Bestellungen_autostart", True)
             FunctionsVars.SetVarValueBool("Online Bestellungen_enabled", True)
         End If
+        Lade()
 
     End Sub
 

@@ -147,13 +147,13 @@ Public Class ucTalleLor
             SetVarValueBool("Online Bestellungen_autostart", True)
             SetVarValueBool("Online Bestellungen_enabled", True)
         End If
+        Lade()
     End Sub
     Private Sub TimerOnlineCheck_Tick(sender As Object, e As EventArgs) Handles TimerOnlineCheck.Tick
 
         Try
 
-            ' Clicking the checkbox does not stop the timer, so this check keeps ticks idle while
-            ' unchecked.
+            ' Ticks stay idle while the box is unchecked.
             If CheckBoxAktiv.Checked Then
 
                 Dim strPathin = settings.Read("TalleLor_in")

@@ -1,7 +1,7 @@
 ' Stand-in for the TalleLor admin API (TalleLor_api_url, here http://localhost:<port>/tallelor/),
 ' form POSTs with Bearer authentication. get_orders (external_branch_id, active_status) answers the
 ' waiting orders of that branch (<data>/tallelor/orders/<id>.json, one order each with "branch_id")
-' as {"error":false,"data":[...]} in ASCII; update_order_status (order_id, status, rider_id) answers the
+' as {"error":false,"data":[...]} in UTF-8; update_order_status (order_id, status, rider_id) answers the
 ' values taken for an order given out. DeinRestaurant.vb uses the same routes.
 Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq
@@ -23,9 +23,7 @@ Module TalleLor
             Answer(ctx, 401, "{""error"":true,""message"":""Unauthorized""}")
         ElseIf p.EndsWith("/get_orders") Then
             Dim orders = Serve(platform, Function(t) CStr(JObject.Parse(t)("branch_id")) = field(branchField))
-            ' Non-ASCII letters come as \u escapes (as PHP's json_encode writes them); the clients read the answer as ASCII.
-            Dim answerJson = New JObject From {{"error", False}, {"data", New JArray(orders.Select(Function(t) JToken.Parse(t)))}}
-            Answer(ctx, 200, JsonConvert.SerializeObject(answerJson, New JsonSerializerSettings With {.StringEscapeHandling = StringEscapeHandling.EscapeNonAscii}))
+            Answer(ctx, 200, New JObject From {{"error", False}, {"data", New JArray(orders.Select(Function(t) JToken.Parse(t)))}}.ToString(Formatting.None))
         ElseIf p.EndsWith("/update_order_status") AndAlso WasServed(platform, field("order_id")) Then
             Dim taken As New JObject(form.Select(Function(kv) New JProperty(kv.Key, kv.Value)))
             Answer(ctx, 200, New JObject From {{"error", False}, {"data", taken}}.ToString(Formatting.None))

@@ -39,11 +39,11 @@ Public MustInherit Class RestaurantAdminTests
         Return Find(Of TextBox)(Plugin(form), "TextBox" & name)
     End Function
 
-    ''' <summary>An order: a delivery paid cash with a variant and an add-on, or a pickup paid online.</summary>
+    ''' <summary>An order: a delivery paid cash with a variant, an add-on and an ß, or a pickup paid online without a delivery time.</summary>
     Private Function Order(id As String, delivery As Boolean) As String
         Dim json = If(delivery,
-            "{'id':'@id','branch_id':'@b','payment_method':'COD','username':'Anna Berger','user_mobile':'0664 1234567','user_email':'anna@example.com',
-              'address':'Graben 12, 1010 Wien','notes':'Bitte klingeln','serviceFee':'0',
+            "{'id':'@id','branch_id':'@b','payment_method':'cod','username':'Anna Berger','user_mobile':'0664 1234567','user_email':'anna@example.com',
+              'address':'Graben 12, 1010 Wien','notes':'Eingang Straßenseite','serviceFee':'0',
               'order_items':[{'product_id':'11','product_name':'Pizza Margherita','variant_name':'groß','tax_percent':'10','quantity':'2','price':'8.50',
                               'add_ons':[{'id':'5','qty':'1','title':'Oliven','price':'1.00'}]}],
               'total':'19.00','delivery_charge':'2.50','final_total':'21.50','delivery_time':'2026-03-20 18:00:00','self_pickup_time':null,
@@ -51,7 +51,7 @@ Public MustInherit Class RestaurantAdminTests
             "{'id':'@id','branch_id':'@b','payment_method':'Stripe','username':'Karl Huber','user_mobile':'0676 7654321','user_email':'',
               'address':'','notes':'','serviceFee':'0',
               'order_items':[{'product_id':'31','product_name':'Lasagne','tax_percent':'10','quantity':'1','price':'9.90'}],
-              'total':'9.90','delivery_charge':'0','final_total':'9.90','delivery_time':'','self_pickup_time':'2026-03-21 13:00:00',
+              'total':'9.90','delivery_charge':'0','final_total':'9.90','self_pickup_time':'2026-03-21 13:00:00',
               'is_self_pick_up':'1','date_added':'2026-03-21 12:30:00'}")
         Return json.Replace("'", """").Replace("@id", id).Replace("@b", branch)
     End Function
@@ -94,8 +94,12 @@ Public MustInherit Class RestaurantAdminTests
                      {"APIKEY", "APIURL", "RiderId", "RestaurantId", "FolderIn"}.Select(Function(b) Ui(Function() Box(form, b).Text)))
         Click(Find(Of CheckBox)(Plugin(form), "CheckBoxAktiv"))
         Assert.False(Settings.ReadBoolean(Sys & "_aktiv"))
+        Click(Find(Of Button)(Plugin(form), "Speichern"))
+        Assert.False(Ui(Function() Timer(form).Enabled))
+        ' Ticking Aktiv again starts the download without Speichern.
         Click(Find(Of CheckBox)(Plugin(form), "CheckBoxAktiv"))
         Assert.True(Settings.ReadBoolean(Sys & "_aktiv"))
+        Assert.True(Ui(Function() Timer(form).Enabled))
         Assert.Equal("true", FunctionsVars.VarValue("Online Bestellungen_enabled"))
     End Sub
 
@@ -108,7 +112,7 @@ Public MustInherit Class RestaurantAdminTests
 
         Assert.Contains($"POST /{Sys.ToLower}/get_orders{vbLf}Authorization: Bearer key-{RunId}{vbLf}{BranchField}={branch}&active_status=pending{vbLf}", Received(Sys.ToLower, since))
         Dim delivery = Sys & ":orderid:" & ids(0)
-        Assert.Equal($"{Sys}|2026-03-20 17:05:00|Zustellung|20.03.2026 18:00:00|Bar|0|21.5000|Bitte klingeln",
+        Assert.Equal($"{Sys}|2026-03-20 17:05:00|Zustellung|20.03.2026 18:00:00|Bar|0|21.5000|Eingang Straßenseite",
                      Vorgang(delivery, "System, Datum, TransportMethode, Zustellzeit, ZahlungsMethode, Bezahlt, SummeBrutto, Notiz"))
         Assert.Equal(If(Sys = "DeinRestaurant", "Pizza Margherita groß", "Pizza Margherita") & "|extra Oliven|Zustellgebühr", Artikel(delivery))
         Assert.Equal($"{Sys}|Abholung|21.03.2026 13:00:00|1|9.9000", Vorgang(Sys & ":orderid:" & ids(1), "System, TransportMethode, Zustellzeit, Bezahlt, SummeBrutto"))
