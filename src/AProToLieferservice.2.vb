@@ -194,6 +194,7 @@ Public Class AProToLieferservice
                 temp = temp.Replace("@products", p_str)
 
                 temp = temp.Replace("@subtotal", CStr(order("totalPrice")))
+                temp = temp.Replace("@totalDiscount", 0)
                 temp = temp.Replace("@total", CStr(order("totalPrice")))
                 temp = temp.Replace("@serviceFee", "")
 

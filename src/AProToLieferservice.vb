@@ -335,6 +335,7 @@ Public Class AProToLieferservice : Implements IConverter
 					xml = xml.Replace("@products", strProductList2)
 					' Befüllen von "subtotal" und "total"
 					xml = xml.Replace("@subtotal", CType(order("totalPrice"), String))
+					xml = xml.Replace("@totalDiscount", 0)
 					xml = xml.Replace("@total", CType(order("totalPrice"), String))
 					xml = xml.Replace("@serviceFee", "")
 

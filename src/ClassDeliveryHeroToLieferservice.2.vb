@@ -209,6 +209,7 @@ Public Class ClassDeliveryHeroToLieferservice
                 Next
                 template = template.Replace("@deliverycosts", deliverycosts)
 
+                template = template.Replace("@totalDiscount", 0)
                 template = template.Replace("@total", json("price")("grandTotal"))
 
                 If TypeOf json("delivery") Is JObject Then

@@ -257,6 +257,7 @@ Public Class ClassDeliveryHeroToLieferservice
 
       mglConfigXML = mglConfigXML.Replace("@deliverycosts", lieferkosten)
 
+      mglConfigXML = mglConfigXML.Replace("@totalDiscount", 0)
       mglConfigXML = mglConfigXML.Replace("@total", CStr(obj("price")("grandTotal")))
 
       If TypeOf obj("delivery") Is JObject Then

@@ -240,6 +240,7 @@ Public Class DeinRestaurantJson2LieferserviceXML
             template = template.Replace("@products", posProducts.ToString)
             template = template.Replace("@subtotal", CStr(order("total")))
             template = template.Replace("@deliverycosts", CStr(order("delivery_charge")))
+            template = template.Replace("@totalDiscount", 0)
             template = template.Replace("@total", CStr(order("final_total")))
             Dim deliveryTime As DateTime = Now
             Try

@@ -159,6 +159,7 @@ Public Class ECaupoToLieferserviceXML
                     ' Subtotal and total are both taken from Payment.Total.
                     template = template.Replace("@subtotal", CStr(oeArray("Payment")("Total")))
                     template = template.Replace("@deliverycosts", CStr(oeArray("Payment")("DeliveryTotal")))
+                    template = template.Replace("@totalDiscount", 0)
                     template = template.Replace("@total", CStr(oeArray("Payment")("Total")))
                     template = template.Replace("@serviceFee", "") '<servicefee unit="€">3</servicefee>
 

@@ -169,6 +169,7 @@ Public Class ECaupoToLieferserviceXML
                     templateStr = templateStr.Replace("@products", produkte)
                     templateStr = templateStr.Replace("@subtotal", order("Payment")("Total"))
                     templateStr = templateStr.Replace("@deliverycosts", order("Payment")("DeliveryTotal"))
+                    templateStr = templateStr.Replace("@totalDiscount", 0)
                     templateStr = templateStr.Replace("@total", order("Payment")("Total"))
                     templateStr = templateStr.Replace("@serviceFee", "")
 

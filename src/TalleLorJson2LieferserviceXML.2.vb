@@ -119,6 +119,7 @@ Public Class TalleLorJson2LieferserviceXML
                 '      '' BETRÄGE
                 content = content.Replace("@subtotal", order("total"))
                 content = content.Replace("@deliverycosts", order("delivery_charge"))
+                content = content.Replace("@totalDiscount", 0)
                 content = content.Replace("@total", order("final_total"))
 
                 'Delivery 	Self Pickup 	Fallback

@@ -151,6 +151,7 @@ Public Class TalleLorJson2LieferserviceXML
                 ' Kasse
                 template = template.Replace("@subtotal", CStr(order("total")))
                 template = template.Replace("@deliverycosts", CStr(order("delivery_charge")))
+                template = template.Replace("@totalDiscount", 0)
                 template = template.Replace("@total", CStr(order("final_total")))
 
                 Dim deliveryTime As DateTime = DateTime.Now

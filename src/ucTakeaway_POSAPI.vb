@@ -168,7 +168,7 @@ Public Class ucTakeaway_POSAPI
                                 ModuleMessages.HandleAppError(ex, Nothing, False)
                             End Try
                         End If
-                        Return
+                        Exit For
                     Next
                 End If
                 LabelLastCheck.Text = "File Prüfung um " & Now()

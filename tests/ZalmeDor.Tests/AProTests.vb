@@ -105,6 +105,7 @@ Public Class AProTests
         Assert.True(WaitFor(Function() Xmls(folderIn, "ok") = 1))
         Assert.Equal("Abholung", Vorgang("apro:orderid:" & id, "TransportMethode"))
         Assert.Contains("<deliverycosts>0</deliverycosts>", File.ReadAllText(folderIn.Replace("\", "/").Replace("/in", "/ok/") & id & ".xml"))
+        Assert.Contains("<totaldiscount>0</totaldiscount>", File.ReadAllText(folderIn.Replace("\", "/").Replace("/in", "/ok/") & id & ".xml"))
     End Sub
 
     <Fact>

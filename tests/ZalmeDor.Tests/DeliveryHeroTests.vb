@@ -114,6 +114,7 @@ Public Class DeliveryHeroTests
         Assert.Equal(3.5D, CDec(Scalar("SELECT Preis_Brutto FROM `buchvorgang-artikel` WHERE Typ = 'AU' AND Nummer = @p0 AND Bezeichnung = 'Zustellgebühr'", n)))
         Assert.Equal(-2D, CDec(Scalar("SELECT Preis_Brutto FROM `buchvorgang-artikel` WHERE Typ = 'AU' AND Nummer = @p0 AND Bezeichnung = '10% Aktion'", n)))
         Assert.Equal(30D, CDec(Scalar("SELECT SummeBrutto FROM buchVorgang WHERE Typ = 'AU' AND Nummer = @p0", n)))
+        Assert.Contains("<totaldiscount>0</totaldiscount>", File.ReadAllText(folderIn.Replace("\", "/").Replace("/in/", "/ok/") & "D" & RunId & ".xml"))
         Assert.Equal("Ringstraße 12, Eingang: A, Stock: 3, Tür: 7", CStr(Scalar("SELECT a.Adresse FROM ofAdressen a JOIN buchVorgang v ON v.KundNr = a.IDNR WHERE v.Typ = 'AU' AND v.Nummer = @p0", n)).Normalize())
     End Sub
 

@@ -96,6 +96,7 @@ Public Class ECaupoTests
         Assert.Equal("ecaupo|2026-03-20 17:05:00|Zustellung|20.03.2026 18:00|Cash|0|21.5000|Bitte klingeln",
                      Vorgang(delivery, "System, Datum, TransportMethode, Zustellzeit, ZahlungsMethode, Bezahlt, SummeBrutto, Notiz"))
         Assert.Equal("Pizza Salami 30cm (scharf)|extra Speck|Zustellgebühr", Artikel(delivery))
+        Assert.Contains("<totaldiscount>0</totaldiscount>", File.ReadAllText(folderIn.Replace("\", "/").Replace("/in", "/ok/") & ids(0) & ".xml"))
         Assert.Equal("ecaupo|2026-03-21 12:30:00|Abholung|1|9.9000", Vorgang("ecaupo:orderid:" & ids(1), "System, Datum, TransportMethode, Bezahlt, SummeBrutto"))
     End Sub
 

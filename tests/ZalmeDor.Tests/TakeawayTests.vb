@@ -167,6 +167,7 @@ Public Class TakeawayTests
         Assert.True(WaitFor(Function() Received("takeaway", since).Split({vbLf}, StringSplitOptions.None).Count(Function(l) l = $"GET /DeliveryHeroPOSPlugin/takeaway/order/{RemoteId("")}") = 2))
         Ui(Sub() form.FileImportChecks())
 
+        Assert.StartsWith("File Prüfung um", Ui(Function() form.UcTakeaway_POSAPI1.LabelLastCheck.Text))
         Assert.Equal(1, OrderRequests("", since))
         Dim n = Nummer("takeawayposapi:orderid:" & name)
         Assert.Null(Eigenschaft(n, "ZalmeDor:InstanzNr"))

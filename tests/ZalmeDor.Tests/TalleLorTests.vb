@@ -115,6 +115,7 @@ Public MustInherit Class RestaurantAdminTests
         Assert.Equal($"{Sys}|2026-03-20 17:05:00|Zustellung|20.03.2026 18:00:00|Bar|0|21.5000|Eingang Straßenseite",
                      Vorgang(delivery, "System, Datum, TransportMethode, Zustellzeit, ZahlungsMethode, Bezahlt, SummeBrutto, Notiz"))
         Assert.Equal(If(Sys = "DeinRestaurant", "Pizza Margherita groß", "Pizza Margherita") & "|extra Oliven|Zustellgebühr", Artikel(delivery))
+        Assert.Contains("<totaldiscount>0</totaldiscount>", File.ReadAllText(folderIn.Replace("\", "/").Replace("/in", "/ok/") & ids(0) & ".xml"))
         Assert.Equal($"{Sys}|Abholung|21.03.2026 13:00:00|1|9.9000", Vorgang(Sys & ":orderid:" & ids(1), "System, TransportMethode, Zustellzeit, Bezahlt, SummeBrutto"))
         Assert.Equal(0L, Scalar("SELECT COUNT(*) FROM buchVorgang WHERE Woher LIKE @p0", "%/" & RunId))
     End Sub
