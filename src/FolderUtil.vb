@@ -6,9 +6,9 @@ Public Class FolderUtil
     Public Shared Sub CreateWorkingFolders(ByVal inFolder As String)
         If Not IO.Directory.Exists(inFolder) Then IO.Directory.CreateDirectory(inFolder)
 
-        ' Every "\in" is replaced, e.g. "c:\bradavik\in\" gives "c:\bradavik\ok\" and "c:\bradavik\nok\".
-        If Not IO.Directory.Exists(inFolder.Replace("\in", "\ok")) Then IO.Directory.CreateDirectory(inFolder.Replace("\in", "\ok"))
-        If Not IO.Directory.Exists(inFolder.Replace("\in", "\nok")) Then IO.Directory.CreateDirectory(inFolder.Replace("\in", "\nok"))
+        ' Every "\in\" is replaced, as the file moves do, e.g. "c:\bradavik\in\" gives "c:\bradavik\ok\" and "c:\bradavik\nok\".
+        If Not IO.Directory.Exists((inFolder & "\").Replace("\in\", "\ok\")) Then IO.Directory.CreateDirectory((inFolder & "\").Replace("\in\", "\ok\"))
+        If Not IO.Directory.Exists((inFolder & "\").Replace("\in\", "\nok\")) Then IO.Directory.CreateDirectory((inFolder & "\").Replace("\in\", "\nok\"))
     End Sub
 
     ''' <summary>

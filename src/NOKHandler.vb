@@ -11,7 +11,7 @@ Public Class NOKHandler
         Dim Folder As String = inFolder
         ' The rejected-files folder is derived from the incoming path, e.g. C:\Sync\in becomes
         ' C:\Sync\nok.
-        Folder = Folder.Replace("\in", "\nok")
+        Folder = (Folder & "\").Replace("\in\", "\nok\")
         If Not System.IO.Directory.Exists(Folder) Then Exit Sub
         Dim Files() As String = ModuleDOS.ListFilesInFolder(Folder, False, "xml")
         If Files IsNot Nothing Then
@@ -30,11 +30,11 @@ Public Class NOKHandler
 
     Private Sub NOKFilesReprocess(ByRef Aktion As Aktion)
         Dim Folder As String = inFolder
-        Dim FolderNOK As String = Folder.Replace("\in", "\nok")
+        Dim FolderNOK As String = (Folder & "\").Replace("\in\", "\nok\")
         Dim Files() As String = ModuleDOS.ListFilesInFolder(FolderNOK, False, "xml")
         If Files IsNot Nothing Then
             For Each Datei In Files
-                Dim NewFile As String = Datei.Replace("\nok", "\in")
+                Dim NewFile As String = Datei.Replace("\nok\", "\in\")
                 ' An incoming file of the same name is kept and the rejected copy is dropped,
                 ' since File.Move throws when the target already exists.
                 If System.IO.File.Exists(NewFile) Then

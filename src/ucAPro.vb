@@ -74,13 +74,13 @@ Public Class ucAPro
                 If Not Directory.Exists(dir) Then
                     Directory.CreateDirectory(dir)
                 End If
-                ' The ok and nok folders come from replacing every "\in" in the path, e.g.
+                ' The ok and nok folders come from replacing every "\in\" in the path, e.g.
                 ' "c:\apro\in\" gives "c:\apro\ok\" and "c:\apro\nok\".
-                If Not Directory.Exists(dir.Replace("\in", "\ok")) Then
-                    Directory.CreateDirectory(dir.Replace("\in", "\ok"))
+                If Not Directory.Exists((dir & "\").Replace("\in\", "\ok\")) Then
+                    Directory.CreateDirectory((dir & "\").Replace("\in\", "\ok\"))
                 End If
-                If Not Directory.Exists(dir.Replace("\in", "\nok")) Then
-                    Directory.CreateDirectory(dir.Replace("\in", "\nok"))
+                If Not Directory.Exists((dir & "\").Replace("\in\", "\nok\")) Then
+                    Directory.CreateDirectory((dir & "\").Replace("\in\", "\nok\"))
                 End If
             End If
 

@@ -89,11 +89,11 @@ Public Class ucDeinRestaurant
                     System.IO.Directory.CreateDirectory(in_folder)
                 End If
                 ' The ok and nok folders are derived from the in folder path by text replacement.
-                If Not System.IO.Directory.Exists(in_folder.Replace("\in", "\ok")) Then
-                    System.IO.Directory.CreateDirectory(in_folder.Replace("\in", "\ok"))
+                If Not System.IO.Directory.Exists((in_folder & "\").Replace("\in\", "\ok\")) Then
+                    System.IO.Directory.CreateDirectory((in_folder & "\").Replace("\in\", "\ok\"))
                 End If
-                If Not System.IO.Directory.Exists(in_folder.Replace("\in", "\nok")) Then
-                    System.IO.Directory.CreateDirectory(in_folder.Replace("\in", "\nok"))
+                If Not System.IO.Directory.Exists((in_folder & "\").Replace("\in\", "\nok\")) Then
+                    System.IO.Directory.CreateDirectory((in_folder & "\").Replace("\in\", "\nok\"))
                 End If
             End If
             TextBoxRiderId.Text = settings.Read("DeinRestaurant_rider_id")

@@ -79,8 +79,8 @@ Public Class ucTalleLor
                 If Not Directory.Exists(folder) Then Directory.CreateDirectory(folder)
                 ' With the default folder "c:\tallelor\in\" this gives "c:\tallelor\ok\" and
                 ' "c:\tallelor\nok\".
-                If Not Directory.Exists(folder.Replace("\in", "\ok")) Then Directory.CreateDirectory(folder.Replace("\in", "\ok"))
-                If Not Directory.Exists(folder.Replace("\in", "\nok")) Then Directory.CreateDirectory(folder.Replace("\in", "\nok"))
+                If Not Directory.Exists((folder & "\").Replace("\in\", "\ok\")) Then Directory.CreateDirectory((folder & "\").Replace("\in\", "\ok\"))
+                If Not Directory.Exists((folder & "\").Replace("\in\", "\nok\")) Then Directory.CreateDirectory((folder & "\").Replace("\in\", "\nok\"))
             End If
 
 

@@ -72,11 +72,11 @@ Public Class ucWeborderPro
                     Directory.CreateDirectory(incoming)
                 End If
                 ' The default "c:\vip\in\" yields "c:\vip\ok\" here and "c:\vip\nok\" below.
-                If Not Directory.Exists(incoming.Replace("\in", "\ok")) Then
-                    Directory.CreateDirectory(incoming.Replace("\in", "\ok"))
+                If Not Directory.Exists((incoming & "\").Replace("\in\", "\ok\")) Then
+                    Directory.CreateDirectory((incoming & "\").Replace("\in\", "\ok\"))
                 End If
-                If Not Directory.Exists(incoming.Replace("\in", "\nok")) Then
-                    Directory.CreateDirectory(incoming.Replace("\in", "\nok"))
+                If Not Directory.Exists((incoming & "\").Replace("\in\", "\nok\")) Then
+                    Directory.CreateDirectory((incoming & "\").Replace("\in\", "\nok\"))
                 End If
             End If
 

@@ -183,9 +183,13 @@ Public Class ImportTests
 
     <Fact>
     Public Sub NokFilesGoBackToInOnRetryAndAreBooked()
-        WriteOrder(NewFolder("imp", "nok"), "1008", OrderXml())
+        ' Under a folder whose name starts with "in", as in the other folder test.
+        Dim folderIn = NewFolder("imp", "inbox", "in")
+        Settings.Write("VIP_in", folderIn)
+        WriteOrder(NewFolder("imp", "inbox", "nok"), "1008", OrderXml())
         form = StartProgram()
-        Dim dialog = Ui(Function() OpenForms(Of Achtung).Single(Function(a) a.TextBoxText.Text.Contains(folderIn.Replace("\in", "\nok"))))
+        Assert.False(Directory.Exists(Path.Combine(Root, "imp", "okbox")))
+        Dim dialog = Ui(Function() OpenForms(Of Achtung).Single(Function(a) a.TextBoxText.Text.Contains(folderIn.Replace("\inbox\in", "\inbox\nok"))))
 
         Click(dialog.ButtonAktion)
 
@@ -197,7 +201,7 @@ Public Class ImportTests
 
     ''' <summary>The file's path in the in folder or the ok/nok folder beside it, for File IO.</summary>
     Private Shared Function FileIn(folder As String, name As String, Optional subFolder As String = "in") As String
-        Return (folder.Replace("\in", "\" & subFolder) & "\" & name & ".xml").Replace("\", "/")
+        Return ((folder & "\").Replace("\in\", "\" & subFolder & "\") & name & ".xml").Replace("\", "/")
     End Function
 
     ''' <summary>The texts of the error mails the ServiceSMS stand-in kept that name the text.</summary>
