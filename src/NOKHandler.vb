@@ -11,7 +11,7 @@ Public Class NOKHandler
         Dim Folder As String = inFolder
         ' The rejected-files folder is derived from the incoming path, e.g. C:\Sync\in becomes
         ' C:\Sync\nok.
-        Folder = (Folder & "\").Replace("\in\", "\nok\")
+        Folder = (Folder & "\").Replace("\in\", "\nok\").TrimEnd("\"c)
         If Not System.IO.Directory.Exists(Folder) Then Exit Sub
         Dim Files() As String = ModuleDOS.ListFilesInFolder(Folder, False, "xml")
         If Files IsNot Nothing Then

@@ -5,12 +5,14 @@ Imports IntraSell_Net_Base
 Public Class CommandTests
     Private Shared nextOrder As Integer = 1
     Private ReadOnly ninjaData As String = Path.Combine(StubData, "ninja")
+    ' The restaurant of this test, so that bookings of earlier runs (same AU numbers) don't count.
+    Private ReadOnly restaurant As String = "132-" & Now.Ticks
 
     Public Sub New()
         Init()
         Settings.Write("Ninja_api_url", StubUrl & "/api/v1/talsavik/webhook/order")
         Settings.Write("Ninja_api_key", "ninja-key")
-        Settings.Write("Ninja_restaurant_id", "132")
+        Settings.Write("Ninja_restaurant_id", restaurant)
         StartProgram()
     End Sub
 
@@ -35,7 +37,7 @@ Public Class CommandTests
 
         Command(Status(nummer, "WIRD ZUGESTELLT"))
 
-        Dim booking = JObjectFile(Path.Combine(ninjaData, "bookings", Uri.EscapeDataString($"ninja:132:AU{nummer}") & ".json"))
+        Dim booking = JObjectFile(Path.Combine(ninjaData, "bookings", Uri.EscapeDataString($"ninja:{restaurant}:AU{nummer}") & ".json"))
         Assert.Equal("Pizza Margherita", CStr(booking("items")(0)("name")))
         Assert.Equal("Huber", CStr(booking("dropoff_location")("contact")("last_name")))
         Assert.Contains("""id"": ""delivery-", CStr(Eigenschaft(nummer, "Send order for delivery response")))
@@ -53,8 +55,6 @@ Public Class CommandTests
 
     <Fact>
     Public Sub TwoOrdersWithinFiveSecondsBothGetACourierWithoutPaymentMethodOrWithTimeSofort()
-        Dim restaurant = "r" & Now.Ticks
-        Settings.Write("Ninja_restaurant_id", restaurant)
         Dim first = BookOrder("VIP")
         Dim second = BookOrder("VIP")
         Scalar("UPDATE buchVorgang SET ZahlungsMethode = NULL WHERE Typ = 'AU' AND Nummer = @p0", first)
