@@ -71,17 +71,7 @@ Public Class ucAPro
             End If
 
             If CheckBoxAktiv.Checked Then
-                If Not Directory.Exists(dir) Then
-                    Directory.CreateDirectory(dir)
-                End If
-                ' The ok and nok folders come from replacing every "\in\" in the path, e.g.
-                ' "c:\apro\in\" gives "c:\apro\ok\" and "c:\apro\nok\".
-                If Not Directory.Exists((dir & "\").Replace("\in\", "\ok\")) Then
-                    Directory.CreateDirectory((dir & "\").Replace("\in\", "\ok\"))
-                End If
-                If Not Directory.Exists((dir & "\").Replace("\in\", "\nok\")) Then
-                    Directory.CreateDirectory((dir & "\").Replace("\in\", "\nok\"))
-                End If
+                FolderUtil.CreateWorkingFolders(dir)
             End If
 
         Catch ex As Exception

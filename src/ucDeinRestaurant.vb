@@ -84,17 +84,7 @@ Public Class ucDeinRestaurant
 
 
             If CheckBoxAktiv.Checked Then
-
-                If Not System.IO.Directory.Exists(in_folder) Then
-                    System.IO.Directory.CreateDirectory(in_folder)
-                End If
-                ' The ok and nok folders are derived from the in folder path by text replacement.
-                If Not System.IO.Directory.Exists((in_folder & "\").Replace("\in\", "\ok\")) Then
-                    System.IO.Directory.CreateDirectory((in_folder & "\").Replace("\in\", "\ok\"))
-                End If
-                If Not System.IO.Directory.Exists((in_folder & "\").Replace("\in\", "\nok\")) Then
-                    System.IO.Directory.CreateDirectory((in_folder & "\").Replace("\in\", "\nok\"))
-                End If
+                FolderUtil.CreateWorkingFolders(in_folder)
             End If
             TextBoxRiderId.Text = settings.Read("DeinRestaurant_rider_id")
             ' The timer runs only while active; its interval of 30000 ms means a download every 30

@@ -76,11 +76,7 @@ Public Class ucTalleLor
             If api_url Is Nothing Or api_url = "" Then api_url = TextBoxAPIURL.Text Else TextBoxAPIURL.Text = api_url
 
             If Me.CheckBoxAktiv.Checked Then
-                If Not Directory.Exists(folder) Then Directory.CreateDirectory(folder)
-                ' With the default folder "c:\tallelor\in\" this gives "c:\tallelor\ok\" and
-                ' "c:\tallelor\nok\".
-                If Not Directory.Exists((folder & "\").Replace("\in\", "\ok\")) Then Directory.CreateDirectory((folder & "\").Replace("\in\", "\ok\"))
-                If Not Directory.Exists((folder & "\").Replace("\in\", "\nok\")) Then Directory.CreateDirectory((folder & "\").Replace("\in\", "\nok\"))
+                FolderUtil.CreateWorkingFolders(folder)
             End If
 
 

@@ -68,16 +68,7 @@ Public Class ucWeborderPro
             End If
 
             If CheckBoxAktiv.Checked Then
-                If Not Directory.Exists(incoming) Then
-                    Directory.CreateDirectory(incoming)
-                End If
-                ' The default "c:\vip\in\" yields "c:\vip\ok\" here and "c:\vip\nok\" below.
-                If Not Directory.Exists((incoming & "\").Replace("\in\", "\ok\")) Then
-                    Directory.CreateDirectory((incoming & "\").Replace("\in\", "\ok\"))
-                End If
-                If Not Directory.Exists((incoming & "\").Replace("\in\", "\nok\")) Then
-                    Directory.CreateDirectory((incoming & "\").Replace("\in\", "\nok\"))
-                End If
+                FolderUtil.CreateWorkingFolders(incoming)
             End If
 
             ' With the link off and the folder missing, the watcher keeps its previous path.
