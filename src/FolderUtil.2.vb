@@ -9,11 +9,10 @@ Public Class FolderUtil
     Public Shared Sub CreateWorkingFolders(inFolder)
         If Not Directory.Exists(inFolder) Then Directory.CreateDirectory(inFolder)
 
-        ' The match is literal, with no escapes: two backslashes then "in", at every occurrence.
-        ' For example, "D:\\in" gives "D:\\ok" and "D:\\nok".
-        If Not Directory.Exists(inFolder.Replace("\\in", "\\ok")) Then Directory.CreateDirectory(inFolder.Replace("\\in", "\\ok"))
+        ' Every "\in\" is replaced, as the file moves do, e.g. "c:\bradavik\in\" gives "c:\bradavik\ok\" and "c:\bradavik\nok\".
+        If Not Directory.Exists((inFolder & "\").Replace("\in\", "\ok\")) Then Directory.CreateDirectory((inFolder & "\").Replace("\in\", "\ok\"))
 
-        If Not Directory.Exists(inFolder.Replace("\\in", "\\nok")) Then Directory.CreateDirectory(inFolder.Replace("\\in", "\\nok"))
+        If Not Directory.Exists((inFolder & "\").Replace("\in\", "\nok\")) Then Directory.CreateDirectory((inFolder & "\").Replace("\in\", "\nok\"))
 
     End Sub
 

@@ -6,20 +6,24 @@ Public Class IntraSellCommandListener
     Private vorgang As IntraSellVorgang = New IntraSellVorgang
     ''' <summary>
     ''' Shared across all instances, so only the first Init call in the process initializes its own
-    ''' vorgang and registers the handler; Init on any later instance does neither.
+    ''' vorgang and registers the handler; Init on any later instance does neither, until the
+    ''' registered instance is destroyed.
     ''' </summary>
     Private Shared InitDone As Boolean = False
+    Private subscribed As Boolean
 
     Public Sub Init()
         If Not InitDone Then
             Vorgang.Init(IntraSell_Dll.FunctionsDB.GetConnString)
             AddHandler ModuleGlobal.CommandRequestEvent, AddressOf CommandRequestHandler
             InitDone = True
+            subscribed = True
         End If
     End Sub
 
     Public Sub Destroy()
         RemoveHandler ModuleGlobal.CommandRequestEvent, AddressOf CommandRequestHandler
+        If subscribed Then InitDone = False
     End Sub
 
     Public Sub CommandRequestHandler(cmd As IntraSellCommand)

@@ -128,11 +128,11 @@ Public Class ucNinja
                 If Not Directory.Exists(inFolder) Then
                     Directory.CreateDirectory(inFolder)
                 End If
-                If Not Directory.Exists(inFolder.Replace("in", "ok")) Then
-                    Directory.CreateDirectory(inFolder.Replace("in", "ok"))
+                If Not Directory.Exists((inFolder & "\").Replace("\in\", "\ok\")) Then
+                    Directory.CreateDirectory((inFolder & "\").Replace("\in\", "\ok\"))
                 End If
-                If Not Directory.Exists(inFolder.Replace("in", "nok")) Then
-                    Directory.CreateDirectory(inFolder.Replace("in", "nok"))
+                If Not Directory.Exists((inFolder & "\").Replace("\in\", "\nok\")) Then
+                    Directory.CreateDirectory((inFolder & "\").Replace("\in\", "\nok\"))
                 End If
             End If
 

@@ -76,13 +76,13 @@ Public Class ucTalleLor
                 If Not Directory.Exists(ordner) Then
                     Directory.CreateDirectory(ordner)
                 End If
-                ' Replace changes every "in" in the path, so the default "c:\tallelor\in\" gives
-                ' "c:\tallelor\ok\" here and "c:\tallelor\nok\" below.
-                If Not Directory.Exists(ordner.Replace("in", "ok")) Then
-                    Directory.CreateDirectory(ordner.Replace("in", "ok"))
+                ' Every "\in\" is replaced, as the file moves do, so the default "c:\tallelor\in\"
+                ' gives "c:\tallelor\ok\" here and "c:\tallelor\nok\" below.
+                If Not Directory.Exists((ordner & "\").Replace("\in\", "\ok\")) Then
+                    Directory.CreateDirectory((ordner & "\").Replace("\in\", "\ok\"))
                 End If
-                If Not Directory.Exists(ordner.Replace("in", "nok")) Then
-                    Directory.CreateDirectory(ordner.Replace("in", "nok"))
+                If Not Directory.Exists((ordner & "\").Replace("\in\", "\nok\")) Then
+                    Directory.CreateDirectory((ordner & "\").Replace("\in\", "\nok\"))
                 End If
 
             End If
@@ -144,6 +144,7 @@ Public Class ucTalleLor
         If CheckBoxAktiv.Checked Then
             FunctionsVars.SetVarValue("Online Bestellungen Lieferservice.at_autostart", "true")
         End If
+        Lade()
     End Sub
 
     Private Sub TimerOnlineCheck_Tick(sender As Object, e As EventArgs) Handles TimerOnlineCheck.Tick
