@@ -125,15 +125,7 @@ Public Class ucNinja
 
             ' Paar Ordner checken, ob vorhanden, und ggf. anlegen
             If CheckBoxAktiv.Checked Then
-                If Not Directory.Exists(inFolder) Then
-                    Directory.CreateDirectory(inFolder)
-                End If
-                If Not Directory.Exists((inFolder & "\").Replace("\in\", "\ok\")) Then
-                    Directory.CreateDirectory((inFolder & "\").Replace("\in\", "\ok\"))
-                End If
-                If Not Directory.Exists((inFolder & "\").Replace("\in\", "\nok\")) Then
-                    Directory.CreateDirectory((inFolder & "\").Replace("\in\", "\nok\"))
-                End If
+                FolderUtil.CreateWorkingFolders(inFolder)
             End If
 
 

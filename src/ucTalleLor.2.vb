@@ -73,18 +73,7 @@ Public Class ucTalleLor
             End If
 
             If CheckBoxAktiv.Checked Then
-                If Not Directory.Exists(ordner) Then
-                    Directory.CreateDirectory(ordner)
-                End If
-                ' Every "\in\" is replaced, as the file moves do, so the default "c:\tallelor\in\"
-                ' gives "c:\tallelor\ok\" here and "c:\tallelor\nok\" below.
-                If Not Directory.Exists((ordner & "\").Replace("\in\", "\ok\")) Then
-                    Directory.CreateDirectory((ordner & "\").Replace("\in\", "\ok\"))
-                End If
-                If Not Directory.Exists((ordner & "\").Replace("\in\", "\nok\")) Then
-                    Directory.CreateDirectory((ordner & "\").Replace("\in\", "\nok\"))
-                End If
-
+                FolderUtil.CreateWorkingFolders(ordner)
             End If
             ' The timer only runs while the box is checked. It fires every 30000 ms (30 s) on the
             ' UI thread.
