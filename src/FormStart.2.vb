@@ -140,7 +140,7 @@ Public Class FormStart
 
     End Sub
 
-    Private Sub Browser_FormClosing(sender As Object, e As System.Windows.Forms.FormClosingEventArgs) Handles Me.Closing
+    Private Sub FormStart_Closing(sender As Object, e As System.Windows.Forms.FormClosingEventArgs) Handles Me.Closing
         ' Any answer other than Yes cancels the close, including the close started by
         ' ButtonBeenden.
         If (MsgBox("Die IntraSell Schnittstellen werden somit beendet, es werden keine Orders importiert. Sicher?", MsgBoxStyle.YesNo) = MsgBoxResult.Yes) Then

@@ -131,7 +131,7 @@ Public Class FormStart
     End Sub
 
 
-    Private Sub Browser_FormClosing(sender As Object, e As CancelEventArgs) Handles Me.Closing
+    Private Sub FormStart_Closing(sender As Object, e As CancelEventArgs) Handles Me.Closing
         If MsgBox("Die IntraSell Schnittstellen werden somit beendet, es werden keine Orders importiert. Sicher?", MsgBoxStyle.YesNo) <> MsgBoxResult.Yes Then
             e.Cancel = True
         End If
