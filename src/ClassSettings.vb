@@ -22,15 +22,13 @@ Public Class AppSmartClient
 
     Public Shared Function LoadSettings() As AppSmartSettings
         Dim setting = New IntraSell_DLL.ClassSettings
-        Dim r = New AppSmartSettings With {
+        Return New AppSmartSettings With {
             .Token = setting.Read("appsmart_token"),
             .Benutzer = setting.Read("appsmart_benutzer"),
             .Passwort = setting.Read("appsmart_passwort"),
             .ApiUrl = setting.Read("appsmart_api_url"),
             .BranchID_Optional = setting.Read("appsmart_branch")
         }
-
-        Return r
     End Function
 
     ''' <summary>
