@@ -38,26 +38,26 @@ Public Module ImportAdressen
         ' Check if customer exists
         If taAdressListe.Rows.Count = 0 Then
             Call ModuleLog.WriteLog(String.Format("Create customer with Vorname {0} and phone {1}", GetSafeString(customer, "firstname"), GetSafeString(customer, "customertelephone")))
-            Dim rBravatra As dsAdressen.ofadressenRow = dsAdressen.ofadressen.NewofadressenRow()
+            Dim newRow As dsAdressen.ofadressenRow = dsAdressen.ofadressen.NewofadressenRow()
 
             If idnr = 0 Then
                 idnr = intrasell.vars.NextId("ofAdressen", "IDNR", "", True)
             End If
 
-            rBravatra.Status = "Neu"
-            rBravatra.IDNR = idnr
+            newRow.Status = "Neu"
+            newRow.IDNR = idnr
 
-            rBravatra.Firma = Left(GetSafeString(customer, "customerbusinessname"), 255)
-            rBravatra.Name = Left(GetSafeString(customer, "lastname"), 50)
-            rBravatra.Vorname = Left(GetSafeString(customer, "firstname"), 50)
-            rBravatra.Tel = Left(StripTel(GetSafeString(customer, "customertelephone")), 50)
-            rBravatra.Email = Left(GetSafeString(customer, "email"), 50)
-            rBravatra.AngelegtAn = Now
-            rBravatra.BHReferenz = ExtSystem
+            newRow.Firma = Left(GetSafeString(customer, "customerbusinessname"), 255)
+            newRow.Name = Left(GetSafeString(customer, "lastname"), 50)
+            newRow.Vorname = Left(GetSafeString(customer, "firstname"), 50)
+            newRow.Tel = Left(StripTel(GetSafeString(customer, "customertelephone")), 50)
+            newRow.Email = Left(GetSafeString(customer, "email"), 50)
+            newRow.AngelegtAn = Now
+            newRow.BHReferenz = ExtSystem
 
             If deliverAddress IsNot Nothing Then
 
-                rBravatra.Adresse = deliveryAddress
+                newRow.Adresse = deliveryAddress
 
                 ' Handle possible PLZ error
                 Dim city As String = Left(GetSafeString(deliverAddress, "city"), 50)
@@ -73,12 +73,12 @@ Public Module ImportAdressen
                     Call ModuleMessages.HandleAppError(ex, Nothing, True)
                 End Try
 
-                rBravatra.PLZ = plz
-                rBravatra.Ort = city
+                newRow.PLZ = plz
+                newRow.Ort = city
 
 
-                rBravatra.AngelegtAn = Now
-                dsAdressen.ofadressen.Rows.Add(rBravatra)
+                newRow.AngelegtAn = Now
+                dsAdressen.ofadressen.Rows.Add(newRow)
 
                 Dim rAdressSettings As dsAdressen._ofadressen_settingsRow
                 rAdressSettings = dsAdressen._ofadressen_settings.New_ofadressen_settingsRow
