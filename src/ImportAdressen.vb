@@ -176,8 +176,7 @@ Public Module ImportAdressen
             End If
         Next
 
-        Dim r As String = sb.ToString()
-        Return r
+        Return sb.ToString()
     End Function
 
 End Module
