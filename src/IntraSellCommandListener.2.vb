@@ -131,7 +131,7 @@ Public Class IntraSellCommandListener
         If sWoher Is Nothing Then Exit Sub
         vorgang.SetVorgangEigenschaft(cmd.Typ, cmd.Nummer, "ZalmeDor:CommandRequestHandler", cmd.Serialize) ' info zum Vorgang 
         ' Created for every status command but used only in the HungryLama branch.
-        Dim KernLib As VorgangInBearbeitung = New VorgangInBearbeitung(cmd.Typ, cmd.Nummer)
+        Dim vorgangInBearbeitung As VorgangInBearbeitung = New VorgangInBearbeitung(cmd.Typ, cmd.Nummer)
         Dim Origin As String = sWoher.Split(CChar(":"))(0)
         ' Other commands leave only the stored command on the order and send nothing.
         If cmd.command = IntraSellCommands.vorgangstatus Then
@@ -146,7 +146,7 @@ Public Class IntraSellCommandListener
             ElseIf sWoher.Contains(Systems.hungrylama.ToString & ":orderid:") Then
                 sWoher = sWoher.Replace(Systems.hungrylama.ToString & ":orderid:", "")
                 Dim HungryLamaConfirm As HungryLamaConfirm = New HungryLamaConfirm
-                SentOK = HungryLamaConfirm.SendOrderStatus(KernLib, sWoher, cmd.Status)
+                SentOK = HungryLamaConfirm.SendOrderStatus(vorgangInBearbeitung, sWoher, cmd.Status)
             ElseIf sWoher.Contains(Systems.VIP.ToString & ":orderid:") Then
                 sWoher = sWoher.Replace(Systems.VIP.ToString & ":orderid:", "")
                 VIPClient.SendOrderStatus(sWoher, "0", cmd.Status)
