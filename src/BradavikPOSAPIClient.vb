@@ -11,7 +11,7 @@ Public Class BradavikPOSAPIClient
   Public Sub New()
   End Sub
 
-  Public Function GebradaVikionSettings(sandbox As Boolean, InstanzNr As String) As TakeawaySettings
+  Public Function GetConnectionSettings(sandbox As Boolean, InstanzNr As String) As TakeawaySettings
     Dim mglSettings As New IntraSell_DLL.ClassSettings
     Dim settings As New TakeawaySettings
 
@@ -107,7 +107,7 @@ Public Class BradavikPOSAPIClient
   ''' <param name="order"></param>
   Public Function SetOrderStatus(sandbox As Boolean, instanzNr As String, order As BradaVikOrderStatusMessage) As String
 
-    Dim settings As TakeawaySettings = GebradaVikionSettings(sandbox, instanzNr)
+    Dim settings As TakeawaySettings = GetConnectionSettings(sandbox, instanzNr)
     Dim res = SetOrderStatus(settings, order)
     Try
       settings.StatusUrl = "https://posapi.takeaway.com/1.0/status"
@@ -180,7 +180,7 @@ Public Class BradavikPOSAPIClient
   ''' <returns></returns>
   Public Async Function GetOrderAsFileAsync(sandbox As Boolean, instanzNr As String) As Task(Of String)
 
-    Dim settings As TakeawaySettings = GebradaVikionSettings(sandbox, instanzNr)
+    Dim settings As TakeawaySettings = GetConnectionSettings(sandbox, instanzNr)
     Dim msg = Await GetOrdersAsync(settings)
 
     Dim response As String = msg

@@ -6,7 +6,7 @@ Imports System.IO
 Public Class BradavikPOSAPIClient
 
 
-    Public Function GebradaVikionSettings(sandbox As Boolean, InstanzNr As String) As TakeawaySettings
+    Public Function GetConnectionSettings(sandbox As Boolean, InstanzNr As String) As TakeawaySettings
         Dim s As New ClassSettings
         Dim res As New TakeawaySettings
 
@@ -65,7 +65,7 @@ Public Class BradavikPOSAPIClient
     End Function
 
     Public Function SetOrderStatus(sandbox As Boolean, instanzNr As String, order As BradaVikOrderStatusMessage) As String
-        Dim settings As TakeawaySettings = GebradaVikionSettings(sandbox, instanzNr)
+        Dim settings As TakeawaySettings = GetConnectionSettings(sandbox, instanzNr)
         Return SetOrderStatus(settings, order)
     End Function
 
@@ -109,7 +109,7 @@ Public Class BradavikPOSAPIClient
 
     Public Async Function GetOrderAsFileAsync(sandbox As Boolean, instanzNr As String) As Threading.Tasks.Task(Of String)
 
-        Dim settings As TakeawaySettings = GebradaVikionSettings(sandbox, instanzNr)
+        Dim settings As TakeawaySettings = GetConnectionSettings(sandbox, instanzNr)
         Dim s As String = Await GetOrdersAsync(settings)
         If s.Contains("") Then
             IO.File.WriteAllText("bradavik_tmp.json", s)

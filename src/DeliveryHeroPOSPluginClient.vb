@@ -15,7 +15,7 @@ Public Class DeliveryHeroPOSPluginClient
     ''' instanzNr is appended to every settings key, so each instance keeps its own URL and
     ''' credentials. In sandbox mode fixed local values are used and no settings are read.
     ''' </summary>
-    Public Function GebradaVikionSettings(sandbox As Boolean, instanzNr As String) As DeliverHeroPOSPluginSettings
+    Public Function GetConnectionSettings(sandbox As Boolean, instanzNr As String) As DeliverHeroPOSPluginSettings
 
         Dim ret = New DeliverHeroPOSPluginSettings
         If sandbox Then
@@ -61,7 +61,7 @@ Public Class DeliveryHeroPOSPluginClient
     ''' </summary>
     Public Function SetOrderStatus(sandbox As Boolean, order As DeliverHeroPOSPluginStatusMessage) As String
         Dim instanzNr = ""
-        Dim mysettings = GebradaVikionSettings(sandbox, instanzNr)
+        Dim mysettings = GetConnectionSettings(sandbox, instanzNr)
 
         Return SetOrderStatus(mysettings, order)
     End Function
@@ -99,7 +99,7 @@ Public Class DeliveryHeroPOSPluginClient
     ''' if there is no new non-empty order.
     ''' </summary>
     Public Async Function GetOrderAsFileAsync(sandbox As Boolean, instanzNr As String) As Task(Of String)
-        Dim settings = GebradaVikionSettings(sandbox, instanzNr)
+        Dim settings = GetConnectionSettings(sandbox, instanzNr)
 
         Dim result = Await DownloadOrdersAsync(settings)
 

@@ -10,7 +10,7 @@ Public Class TakeawayPOSAPIClient
 
     Dim settings As New IntraSell_DLL.ClassSettings
 
-    Public Function GebradaVikionSettings(ByVal InstanzNr As [String]) As TakeawaySettings
+    Public Function GetConnectionSettings(ByVal InstanzNr As [String]) As TakeawaySettings
         Dim mSettings As New IntraSell_DLL.ClassSettings
         Dim result As New TakeawaySettings
 
@@ -62,7 +62,7 @@ Public Class TakeawayPOSAPIClient
     End Function
 
     Public Function SetOrderStatus(ByVal instanzNr As String, ByVal orderStatus As TakeawayOrderStatusMessage) As String
-        Dim settings As TakeawaySettings = GebradaVikionSettings(instanzNr)
+        Dim settings As TakeawaySettings = GetConnectionSettings(instanzNr)
         Return SendOrderStatus(settings, orderStatus)
     End Function
 
@@ -150,7 +150,7 @@ Public Class TakeawayPOSAPIClient
     ''' </summary>
     Public Async Function GetOrderAsFileAsync(ByVal instanzNr As String) As Task(Of String)
 
-        Dim settings As TakeawaySettings = GebradaVikionSettings(instanzNr)
+        Dim settings As TakeawaySettings = GetConnectionSettings(instanzNr)
 
         Dim ordersstring As String = Await GetOrdersAsync(settings)
         Dim orders As JArray = JsonConvert.DeserializeObject(ordersstring)

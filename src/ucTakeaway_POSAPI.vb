@@ -41,7 +41,7 @@ Public Class ucTakeaway_POSAPI
             ModuleLog.WriteLog("LADE Takeaway POSAPI" & InstanzNr)
             LoadConfig()
 
-            Dim takeawaySettings As TakeawaySettings = client.GebradaVikionSettings(InstanzNr)
+            Dim takeawaySettings As TakeawaySettings = client.GetConnectionSettings(InstanzNr)
 
             ' New orders are announced on the topic "<username>/takeaway/neworder", taken from the
             ' stored connection settings.
@@ -60,7 +60,7 @@ Public Class ucTakeaway_POSAPI
         Try
             Dim mqttSettings As Boolean = settings.ReadBoolean($"takeaway_POSAPI_aktiv{InstanzNr}")
             If mqttSettings = True Then
-                Dim takeawaySettings As TakeawaySettings = client.GebradaVikionSettings(InstanzNr)
+                Dim takeawaySettings As TakeawaySettings = client.GetConnectionSettings(InstanzNr)
                 Dim loginTask As Task(Of String) = client.Login(takeawaySettings)
             End If
         Catch ex As Exception
@@ -298,7 +298,7 @@ Public Class ucTakeaway_POSAPI
 
     Private Async Sub btnLogin_Click(sender As Object, e As EventArgs) Handles btnLogin.Click
         Try
-            Dim takeawaySettings As TakeawaySettings = client.GebradaVikionSettings(InstanzNr)
+            Dim takeawaySettings As TakeawaySettings = client.GetConnectionSettings(InstanzNr)
             Dim loginResult As String = Await client.Login(takeawaySettings)
             ModuleLog.WriteLog("Login: " & loginResult)
             btnLogin.BackColor = Color.Green
@@ -309,7 +309,7 @@ Public Class ucTakeaway_POSAPI
 
     Private Async Sub btnLogout_Click(sender As Object, e As EventArgs) Handles btnLogout.Click
         Try
-            Dim takeawaySettings As TakeawaySettings = client.GebradaVikionSettings(InstanzNr)
+            Dim takeawaySettings As TakeawaySettings = client.GetConnectionSettings(InstanzNr)
             Dim logoutResult As String = Await client.Logout(takeawaySettings)
             ModuleLog.WriteLog("Logout: " & logoutResult)
             btnLogout.BackColor = Color.Green
