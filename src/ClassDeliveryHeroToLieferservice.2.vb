@@ -223,9 +223,9 @@ Public Class ClassDeliveryHeroToLieferservice
                 template = template.Replace("@orderdate", bestelldatum)
 
 
-                Dim ehole As Boolean = json("expeditionType").ToString() = "pickup"
+                Dim abholung As Boolean = json("expeditionType").ToString() = "pickup"
 
-                template = template.Replace("@delivery", Not ehole)
+                template = template.Replace("@delivery", Not abholung)
 
 
 

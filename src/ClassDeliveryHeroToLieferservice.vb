@@ -274,9 +274,9 @@ Public Class ClassDeliveryHeroToLieferservice
       mglConfigXML = mglConfigXML.Replace("@orderdate", createdAtTime)
 
 
-      Dim lieferung As Boolean = (obj("expeditionType").ToString() = "pickup")
+      Dim abholung As Boolean = (obj("expeditionType").ToString() = "pickup")
 
-      mglConfigXML = mglConfigXML.Replace("@delivery", Not lieferung)
+      mglConfigXML = mglConfigXML.Replace("@delivery", Not abholung)
 
       res.Add(name)
 
