@@ -70,7 +70,7 @@ Public Class ClassDeliveryHeroToLieferservice
                     liefern = json("delivery")("address").Children().Any
                 End If
 
-                Dim extravorstadt_Address As String = ""
+                Dim adresseZusatzinfo As String = ""
                 If liefern Then
                     Dim jsonAddress = json("delivery")("address")
                     template = template.Replace("@street", jsonAddress("street"))
@@ -83,7 +83,7 @@ Public Class ClassDeliveryHeroToLieferservice
                     template = template.Replace("@entrance", jsonAddress("entrance"))
                     template = template.Replace("@stock", jsonAddress("floor"))
                     template = template.Replace("@door", jsonAddress("flatNumber"))
-                    extravorstadt_Address = jsonAddress("deliveryInstructions")
+                    adresseZusatzinfo = jsonAddress("deliveryInstructions")
                 Else
                     ' Abholung
                     template = template.Replace("@street", "")
@@ -99,8 +99,8 @@ Public Class ClassDeliveryHeroToLieferservice
 
 
                 Dim customerremarks As String = json("comments")("customerComment")
-                If Not String.IsNullOrEmpty(extravorstadt_Address) Then
-                    customerremarks &= extravorstadt_Address
+                If Not String.IsNullOrEmpty(adresseZusatzinfo) Then
+                    customerremarks &= adresseZusatzinfo
                 End If
 
 
