@@ -165,9 +165,7 @@ Public Class BradavikPOSAPIClient
 
     IntraSell_DLL.ModuleLog.WriteLog("Lieferservice POSAPI call " & url)
 
-    Dim data = Await wc.DownloadStringTaskAsync(url)
-
-    Return data
+    Return Await wc.DownloadStringTaskAsync(url)
 
   End Function
 

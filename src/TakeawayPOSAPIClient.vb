@@ -96,8 +96,7 @@ Public Class TakeawayPOSAPIClient
             mUrl = mUrl.Replace("{restaurant}", settings.restaurantid)
             mUrl = mUrl.Replace("{apiKey}", settings.API_KEY)
             WriteLog("Takeaway POSAPI call login " + mUrl.Replace("/apiKey/" + settings.API_KEY, "/apiKey/***"))
-            Dim mString As String = Await mClient.DownloadStringTaskAsync(mUrl)
-            Return mString
+            Return Await mClient.DownloadStringTaskAsync(mUrl)
         Catch ex As Exception
             ' On failure the exception message is returned in place of the response body.
             HandleAppError(ex, "Login fehlgeschlagen!", False)
@@ -113,8 +112,7 @@ Public Class TakeawayPOSAPIClient
             mUrl = mUrl.Replace("{restaurant}", settings.restaurantid)
             mUrl = mUrl.Replace("{apiKey}", settings.API_KEY)
             WriteLog("Takeaway POSAPI call logout " + mUrl.Replace("/apiKey/" + settings.API_KEY, "/apiKey/***"))
-            Dim mString As String = Await mClient.DownloadStringTaskAsync(mUrl)
-            Return mString
+            Return Await mClient.DownloadStringTaskAsync(mUrl)
         Catch ex As Exception
             ' On failure Nothing is returned.
             HandleAppError(ex, Nothing, False)
@@ -128,8 +126,7 @@ Public Class TakeawayPOSAPIClient
         ' This URL holds no API key, so it is logged in full.
         Dim mUrl As String = mUrlTemplate.Replace("<remoteId>", settings.username)
         WriteLog("Takeaway POSAPI call " + mUrl)
-        Dim mstring As String = Await mClient.DownloadStringTaskAsync(mUrl)
-        Return mstring
+        Return Await mClient.DownloadStringTaskAsync(mUrl)
     End Function
 
 
@@ -140,8 +137,7 @@ Public Class TakeawayPOSAPIClient
         ' The only caller has already rejected names with invalid file name characters.
         mUrlOrder = mUrlOrder.Replace("<orderfilename>", orderfilename)
         WriteLog("DeliveryHeroPOSPluginClient POSAPI call " + mUrlOrder)
-        Dim mstring As String = Await mClient.DownloadStringTaskAsync(mUrlOrder)
-        Return mstring
+        Return Await mClient.DownloadStringTaskAsync(mUrlOrder)
     End Function
 
 
