@@ -1,6 +1,5 @@
 Imports System.IO
 Imports IntraSell_DLL
-Imports ZENNETRA.IntraSell.DLL
 Imports IntraSell_DLL.ModuleLog
 Imports IntraSell_Net_Base
 
