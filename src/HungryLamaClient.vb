@@ -10,7 +10,7 @@ Imports System.Threading.Tasks
 Public Class HungryLamaClient
     Inherits AbstractClient
 
-    Public Function GebradaVikionSettings(sandbox As Boolean) As HungryLamaClientSettings
+    Public Function GetConnectionSettings(sandbox As Boolean) As HungryLamaClientSettings
         Dim config As New ClassSettings
         Dim result As New HungryLamaClientSettings
         If sandbox = True Then
@@ -80,7 +80,7 @@ Public Class HungryLamaClient
     End Function
 
     Public Function SendOrderStatus(sandbox As Boolean, ByVal order As HungryLamaOrderStatusMessage) As String
-        Dim settings As HungryLamaClientSettings = GebradaVikionSettings(sandbox)
+        Dim settings As HungryLamaClientSettings = GetConnectionSettings(sandbox)
         Return SendOrderStatus(settings, order)
     End Function
 
@@ -110,7 +110,7 @@ Public Class HungryLamaClient
     End Function
 
     Public Async Function GetOrderAsFileAsync(sandbox As Boolean) As Task(Of String)
-        Dim fileContent As String = Await GetOrdersAsync(GebradaVikionSettings(sandbox))
+        Dim fileContent As String = Await GetOrdersAsync(GetConnectionSettings(sandbox))
         If fileContent.Contains("") Then
             ' The file is written to the working directory, and each call overwrites it.
             Dim targetFilename As String = "hungrylama_tmp.json"
