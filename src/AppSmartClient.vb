@@ -97,9 +97,7 @@ Public Class AppSmartClient
         Dim client = GetWebClient(settings)
 
         ModuleLog.WriteLog("AppSmart call " & settings.OrdersUrl)
-        Dim tmp As String = Await client.DownloadStringTaskAsync(settings.OrdersUrl)
-
-        Return tmp
+        Return Await client.DownloadStringTaskAsync(settings.OrdersUrl)
 
     End Function
 
