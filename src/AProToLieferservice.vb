@@ -93,8 +93,7 @@ Public Class AProClient
 
 
 		ModuleLog.WriteLog("APro call " & settings.ApiUrl)
-		Dim resp = Await aClient.DownloadStringTaskAsync(settings.ApiUrl)
-		Return resp
+		Return Await aClient.DownloadStringTaskAsync(settings.ApiUrl)
 	End Function
 
 	Public Async Function GetOrderAsFileAsync(settings As AProSettings) As Task(Of String)
