@@ -100,12 +100,10 @@ Public Class HungryLamaClient
             writeStream.Write(bytes, 0, bytes.Length)
             writeStream.Close()
             WriteLog("HungryLama POSAPI SetOrderStatus OK")
-            Dim msg = "HungryLama erfolgreich informiert: " & status
-            Return msg
+            Return "HungryLama erfolgreich informiert: " & status
         Catch ex As Exception
             WriteLog("HungryLama POSAPI SetOrderStatus FAILED " & ex.Message)
-            Dim msg = "HungryLama konnte nicht informiert werden: " & ex.Message
-            Return msg
+            Return "HungryLama konnte nicht informiert werden: " & ex.Message
         End Try
     End Function
 
