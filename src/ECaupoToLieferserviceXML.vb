@@ -207,9 +207,7 @@ Public Class ECaupoToLieferserviceXML
     ''' local.
     ''' </summary>
     Public Shared Function TimestampToDate(jToken As Object) As Date
-        Dim testdate = CDate(jToken).ToLocalTime()
-
-        Return testdate
+        Return CDate(jToken).ToLocalTime()
 
     End Function
 
