@@ -191,7 +191,7 @@ Public Class ClassAppSmartToLieferservice
                     Try
                         ' The three values are added, e.g. 20.00 + 2.50 + -3.00 gives 19.5. If
                         ' this throws, the order price text is kept as the total.
-                        total = CDec(ToDecimal(order("orderprice").InnerText) + ToDecimal(order("deliverycosts").InnerText) + ToDecimal(orderDiscountEle?.InnerText)).ToString(CultureInfo.InvariantCulture)
+                        total = (ToDecimal(order("orderprice").InnerText) + ToDecimal(order("deliverycosts").InnerText) + ToDecimal(orderDiscountEle?.InnerText)).ToString(CultureInfo.InvariantCulture)
                     Catch ex As Exception
                         'gesamt nehmen
                     End Try
