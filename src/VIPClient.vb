@@ -1,7 +1,6 @@
 Imports System.Net
 Imports System.Runtime.InteropServices
 
-Imports ZENNETRA.IntraSell.DLL
 Imports System.Xml
 Imports System.Xml.Serialization
 
