@@ -56,12 +56,12 @@ Public Class ucDeinRestaurant
             Else
                 in_folder = TextBoxFolderIn.Text
             End If
-            Dim api_key As String = settings.Read("DeinRestaurant_restaurant_id")
+            Dim restaurant_id As String = settings.Read("DeinRestaurant_restaurant_id")
 
-            TextBoxRestaurantId.Text = api_key
+            TextBoxRestaurantId.Text = restaurant_id
             ' A missing restaurant ID or key shows a red placeholder and forces the panel
             ' inactive, which also keeps the timer off.
-            If api_key Is Nothing Then
+            If restaurant_id Is Nothing Then
                 TextBoxRestaurantId.BackColor = Color.Red
                 TextBoxRestaurantId.Text = "Restaurant ID hier ..."
                 CheckBoxAktiv.Checked = False
