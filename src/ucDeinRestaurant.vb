@@ -166,7 +166,7 @@ Public Class ucDeinRestaurant
                 Dim jsonfile As String = in_folder & "DeinRestaurant_orders.json"
 
                 System.IO.File.WriteAllText(jsonfile, jsonstring)
-                Dim options As List(Of String) = converter.Convert(in_folder, jsonfile, Systems.DeinRestaurant)
+                Dim newFiles As List(Of String) = converter.Convert(in_folder, jsonfile, Systems.DeinRestaurant)
 
             End If
 
