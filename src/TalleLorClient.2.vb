@@ -83,7 +83,7 @@ Public Class TalleLorClient
                     ' returned by a later poll is not written again.
                     If Not geladeneDataien.Contains(fn) Then
                         'Entry ist als JSON/JObject vorhanden
-                        Dim OrderJSON As String = DirectCast(Entry, JToken).ToString
+                        Dim OrderJSON As String = Entry.ToString
                         If OrderJSON.Length > 0 Then
                             System.IO.File.WriteAllText(fn, OrderJSON)
                         End If

@@ -72,7 +72,7 @@ Public Class TalleLorClient
 
                     If Not geladeneDataien.Contains(targetFilePath) Then
 
-                        Dim content = CType(order_item, JToken).ToString
+                        Dim content = order_item.ToString
                         If content.Length > 0 Then
                             File.WriteAllText(targetFilePath, content)
                         End If
