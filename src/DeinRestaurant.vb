@@ -36,8 +36,7 @@ Public Class DeinRestaurantClient
         values.Add("partner_id", restaurant_id)
         values.Add("active_status", "pending")
 
-        Dim response As String = Post(url, values)
-        Return response
+        Return Post(url, values)
     End Function
 
 

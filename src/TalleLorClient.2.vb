@@ -28,9 +28,7 @@ Public Class TalleLorClient
         mrpClient.Headers.Add("Content-Type",
                               "application/x-www-form-urlencoded")
         Dim response_data As Byte() = mrpClient.UploadValues(url, "POST", parameters)
-        Dim out As String = Encoding.UTF8.GetString(response_data)
-
-        Return out
+        Return Encoding.UTF8.GetString(response_data)
     End Function
     Public Function DownloadOrdersAsJson()
 
@@ -50,8 +48,7 @@ Public Class TalleLorClient
         'We could add more statusses but for now, oly pending
         parameters.Add("active_status", "pending")
 
-        Dim Response As String = Post(url, parameters)
-        Return (Response)
+        Return Post(url, parameters)
 
     End Function
 

@@ -42,8 +42,7 @@ Public Class TalleLorClient
         param.Add("external_branch_id", restaurantId)
         param.Add("active_status", "pending")
 
-        Dim orderList = Me.Post(getOrdersUrl, param)
-        Return orderList
+        Return Me.Post(getOrdersUrl, param)
     End Function
 
     Public Sub DownloadOrdersToFiles()
