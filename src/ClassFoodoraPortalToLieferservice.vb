@@ -1,5 +1,5 @@
 Imports System.Globalization
-Imports BravaTra_DLL
+Imports IntraSell_DLL
 Imports Newtonsoft
 Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq

@@ -1,6 +1,6 @@
 Imports System.Globalization
-Imports BravaTra_DLL
-Imports BravaTra_Net_Web_Data_DLL
+Imports IntraSell_DLL
+Imports IntraSell_Net_Web_Data_DLL
 Imports Newtonsoft
 Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq
