@@ -66,16 +66,16 @@ Public Class ClassEssenserviceToLieferservice
                             productNode = productNode.Replace("@product_price", product.Item("price"))
                             productNode = productNode.Replace("@product_categoryname", product.Item("category"))
                             'Sidedishes
-                            Dim sundishesString As String = ""
+                            Dim sidedishes As String = ""
                             If product.Item("sideDishes") IsNot Nothing Then
                                 For Each sidedish As JToken In product.Item("sideDishes")
                                     Dim sidedishNode As String = ZalmeDor.Template.SIDEDISHES_NODE
                                     sidedishNode = sidedishNode.Replace("@sidedish_name", sidedish.Item("name"))
                                     sidedishNode = sidedishNode.Replace("@sidedish_price", sidedish.Item("price"))
-                                    sundishesString = sundishesString & sidedishNode
+                                    sidedishes = sidedishes & sidedishNode
                                 Next
                             End If
-                            productNode = productNode.Replace("@sidedishes", sundishesString)
+                            productNode = productNode.Replace("@sidedishes", sidedishes)
                             products &= productNode
                         Next
                         ' Each fee becomes its own product line with count 1 and the fee value as
