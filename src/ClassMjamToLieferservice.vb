@@ -181,8 +181,8 @@ Public Class ClassMjamToLieferservice
                 karteivorlage = karteivorlage.Replace("@deliverycosts", 0)
                 karteivorlage = karteivorlage.Replace("@totalDiscount", 0)
                 karteivorlage = karteivorlage.Replace("@total", currentJToken("total"))
-                Dim startweis = TimestampToDate(currentJToken("deliverAt"))
-                karteivorlage = karteivorlage.Replace("@deliverytime", startweis)
+                Dim deliveryTime = TimestampToDate(currentJToken("deliverAt"))
+                karteivorlage = karteivorlage.Replace("@deliverytime", deliveryTime)
                 karteivorlage = karteivorlage.Replace("@orderdate", TimestampToDate(currentJToken("timestamp")))
 
                 Dim hasDeliveryMan As Boolean = currentJToken("hasPickupTime")
