@@ -279,16 +279,13 @@ Public Class ClassMjamRestaurantPartnerToLieferservice
                 ' "12/31/2020 23:00:00"
                 Return UTCToDateMjam(jToken)
             End If
-            Dim d = Date.Parse(jToken)
-            Return d
+            Return Date.Parse(jToken)
         Catch ex As Exception
             Throw ex
         End Try
     End Function
     Public Shared Function UTCToDateMjam(jToken As String) As DateTime
-        Dim dt = DateTime.ParseExact(jToken, "MM/dd/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture)
-
-        Return dt
+        Return DateTime.ParseExact(jToken, "MM/dd/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture)
     End Function
     Public Shared Function TimestampToDate(jToken As String) As DateTime
         Dim dt = DateTime.ParseExact("19700101", "yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture)

@@ -258,8 +258,7 @@ Public Class ClassMjamRestaurantPartnerToLieferservice
             If jToken.Contains("/") Then
                 Return UTCToDateMjam(jToken)
             Else
-                Dim dDatum As DateTime = DateTime.Parse(jToken)
-                Return dDatum
+                Return DateTime.Parse(jToken)
             End If
         Catch ex As Exception
             Throw ex
@@ -269,9 +268,7 @@ Public Class ClassMjamRestaurantPartnerToLieferservice
     Public Shared Function UTCToDateMjam(jToken As String) As DateTime
         Dim format As String
         format = "MM/dd/yyyy HH:mm:ss"
-        Dim dDatum As DateTime = DateTime.ParseExact(jToken, format, CultureInfo.InvariantCulture)
-
-        Return dDatum
+        Return DateTime.ParseExact(jToken, format, CultureInfo.InvariantCulture)
 
 
     End Function
