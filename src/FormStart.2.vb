@@ -217,7 +217,7 @@ Public Class FormStart
             TextBoxIntraSell.Text = connstring
 
 
-            SebradaVikion(connstring)
+            SetConnection(connstring)
         Catch ex As Exception
             Dim log = "Cannot load config, because of " & ex.Message
             IntraSell_Net_Base.ModuleLog.Log(log)

@@ -238,7 +238,7 @@ Public Class FormStart
                 AppConfigFileSettings.UpdateAppSettings("ZalmeDor.My.MySettings.intrasell_daten_2ConnectionString", constr)
                 My.Settings.Reload()
                 TextBoxIntraSell.Text = constr
-                SebradaVikion(constr)
+                SetConnection(constr)
             End If
 
         Catch ex As Exception

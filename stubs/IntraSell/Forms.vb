@@ -36,7 +36,7 @@ Namespace IntraSell_Net_Base
         End Function
 
         ''' <summary>Sets the connection the window works on.</summary>
-        Public Sub SebradaVikion(connectionString As String)
+        Public Sub SetConnection(connectionString As String)
             Me.ConnectionString = connectionString
         End Sub
 
