@@ -12,7 +12,7 @@ Public Class BradavikPOSAPIClient
   End Sub
 
   Public Function GetConnectionSettings(sandbox As Boolean, InstanzNr As String) As TakeawaySettings
-    Dim mglSettings As New IntraSell_DLL.ClassSettings
+    Dim mSettings As New IntraSell_DLL.ClassSettings
     Dim settings As New TakeawaySettings
 
 
@@ -30,7 +30,7 @@ Public Class BradavikPOSAPIClient
       ' Polling API URL
       '
       Dim ordersUrl As String
-      ordersUrl = mglSettings.Read("bradavik_POSAPI_api_url" & InstanzNr)
+      ordersUrl = mSettings.Read("bradavik_POSAPI_api_url" & InstanzNr)
       If ordersUrl Is Nothing Then Return Nothing
 
       settings.OrdersUrl = ordersUrl
@@ -42,10 +42,10 @@ Public Class BradavikPOSAPIClient
       End If
 
 
-      settings.API_KEY = mglSettings.Read("bradavik_POSAPI_api_key" & InstanzNr)
-      settings.restaurantid = mglSettings.Read("bradavik_POSAPI_restaurant_id" & InstanzNr)
-      settings.username = mglSettings.Read("bradavik_POSAPI_restaurant_username" & InstanzNr)
-      settings.password = mglSettings.Read("bradavik_POSAPI_restaurant_password" & InstanzNr)
+      settings.API_KEY = mSettings.Read("bradavik_POSAPI_api_key" & InstanzNr)
+      settings.restaurantid = mSettings.Read("bradavik_POSAPI_restaurant_id" & InstanzNr)
+      settings.username = mSettings.Read("bradavik_POSAPI_restaurant_username" & InstanzNr)
+      settings.password = mSettings.Read("bradavik_POSAPI_restaurant_password" & InstanzNr)
 
     End If
 
