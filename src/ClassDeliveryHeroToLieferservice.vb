@@ -40,7 +40,7 @@ Public Class ClassDeliveryHeroToLieferservice
       Dim obj As JObject = JsonConvert.DeserializeObject(json)
 
 
-      Dim mglConfigXML = System.IO.File.ReadAllText("empty_lieferservice_template.xml")
+      Dim template = System.IO.File.ReadAllText("empty_lieferservice_template.xml")
       Dim uniqueID As String = obj("token").ToString
 
       If uniqueID.IndexOfAny(Path.GetInvalidFileNameChars()) >= 0 Then
@@ -58,38 +58,38 @@ Public Class ClassDeliveryHeroToLieferservice
 
 
       'Restaurantintern ID des Kunden
-      mglConfigXML = mglConfigXML.Replace("@restaurantid", CStr(obj("platformRestaurant")("id")))
+      template = template.Replace("@restaurantid", CStr(obj("platformRestaurant")("id")))
 
 
-      mglConfigXML = mglConfigXML.Replace("@newcustomer", "true")
-      mglConfigXML = mglConfigXML.Replace("@source", CStr(obj("localInfo")("platform")))
-      mglConfigXML = mglConfigXML.Replace("@code", CStr(obj("code")))
+      template = template.Replace("@newcustomer", "true")
+      template = template.Replace("@source", CStr(obj("localInfo")("platform")))
+      template = template.Replace("@code", CStr(obj("code")))
 
 
       If (obj("payment") IsNot Nothing) Then
 
-        mglConfigXML = mglConfigXML.Replace("@paymentreference", CStr(obj("payment")("remoteCode")))
+        template = template.Replace("@paymentreference", CStr(obj("payment")("remoteCode")))
 
-        mglConfigXML = mglConfigXML.Replace("@paymentmethod", CStr(obj("payment")("type")))
+        template = template.Replace("@paymentmethod", CStr(obj("payment")("type")))
 
         If obj("payment")("requiredMoneyChange") <> "" Then
-          mglConfigXML = mglConfigXML.Replace("@paysexact", "false")
+          template = template.Replace("@paysexact", "false")
         Else
-          mglConfigXML = mglConfigXML.Replace("@paysexact", "true")
+          template = template.Replace("@paysexact", "true")
         End If
 
-        mglConfigXML = mglConfigXML.Replace("@electronicallypaid", (obj("payment")("type") = "paid").ToString())
+        template = template.Replace("@electronicallypaid", (obj("payment")("type") = "paid").ToString())
       End If
 
-      mglConfigXML = mglConfigXML.Replace("@alternativeamount", "0")
+      template = template.Replace("@alternativeamount", "0")
 
 
-      mglConfigXML = mglConfigXML.Replace("@customerbusinessname", "-")
-      mglConfigXML = mglConfigXML.Replace("@customername", CStr(obj("customer")("lastName")))
-      mglConfigXML = mglConfigXML.Replace("@firstname", CStr(obj("customer")("firstName")))
-      mglConfigXML = mglConfigXML.Replace("@lastname", CStr(obj("customer")("lastName")))
-      mglConfigXML = mglConfigXML.Replace("@customertelephone", CStr(obj("customer")("mobilePhone")))
-      mglConfigXML = mglConfigXML.Replace("@email", CStr(obj("customer")("email")))
+      template = template.Replace("@customerbusinessname", "-")
+      template = template.Replace("@customername", CStr(obj("customer")("lastName")))
+      template = template.Replace("@firstname", CStr(obj("customer")("firstName")))
+      template = template.Replace("@lastname", CStr(obj("customer")("lastName")))
+      template = template.Replace("@customertelephone", CStr(obj("customer")("mobilePhone")))
+      template = template.Replace("@email", CStr(obj("customer")("email")))
 
 
       Dim hatBestellAdresse As Boolean = True
@@ -104,24 +104,24 @@ Public Class ClassDeliveryHeroToLieferservice
 
       If hatBestellAdresse = True Then
         Dim adresse = obj("delivery")("address")
-        mglConfigXML = mglConfigXML.Replace("@street", CStr(adresse("street")))
-        mglConfigXML = mglConfigXML.Replace("@housenumber", CStr(adresse("number")))
-        mglConfigXML = mglConfigXML.Replace("@postcode", CStr(adresse("postcode")))
-        mglConfigXML = mglConfigXML.Replace("@deliveryarea", CStr(adresse("district"))) 'Stadtbezirk?
-        mglConfigXML = mglConfigXML.Replace("@city", CStr(adresse("city")))
-        mglConfigXML = mglConfigXML.Replace("@entrance", CStr(adresse("entrance")))
-        mglConfigXML = mglConfigXML.Replace("@stock", CStr(adresse("floor")))
-        mglConfigXML = mglConfigXML.Replace("@door", CStr(adresse("flatNumber")))
+        template = template.Replace("@street", CStr(adresse("street")))
+        template = template.Replace("@housenumber", CStr(adresse("number")))
+        template = template.Replace("@postcode", CStr(adresse("postcode")))
+        template = template.Replace("@deliveryarea", CStr(adresse("district"))) 'Stadtbezirk?
+        template = template.Replace("@city", CStr(adresse("city")))
+        template = template.Replace("@entrance", CStr(adresse("entrance")))
+        template = template.Replace("@stock", CStr(adresse("floor")))
+        template = template.Replace("@door", CStr(adresse("flatNumber")))
         adresseZusatzinfo = adresse("deliveryInstructions")
       Else
-        mglConfigXML = mglConfigXML.Replace("@street", "")
-        mglConfigXML = mglConfigXML.Replace("@housenumber", "")
-        mglConfigXML = mglConfigXML.Replace("@postcode", "")
-        mglConfigXML = mglConfigXML.Replace("@deliveryarea", "")
-        mglConfigXML = mglConfigXML.Replace("@city", "")
-        mglConfigXML = mglConfigXML.Replace("@entrance", "")
-        mglConfigXML = mglConfigXML.Replace("@stock", "")
-        mglConfigXML = mglConfigXML.Replace("@door", "")
+        template = template.Replace("@street", "")
+        template = template.Replace("@housenumber", "")
+        template = template.Replace("@postcode", "")
+        template = template.Replace("@deliveryarea", "")
+        template = template.Replace("@city", "")
+        template = template.Replace("@entrance", "")
+        template = template.Replace("@stock", "")
+        template = template.Replace("@door", "")
 
       End If
 
@@ -131,7 +131,7 @@ Public Class ClassDeliveryHeroToLieferservice
         zusatzinfo = zusatzinfo & adresseZusatzinfo
       End If
 
-      mglConfigXML = mglConfigXML.Replace("@customerremarks", zusatzinfo)
+      template = template.Replace("@customerremarks", zusatzinfo)
 
 
       Dim produkteXML As String = ""
@@ -242,9 +242,9 @@ Public Class ClassDeliveryHeroToLieferservice
         Next
       End If
 
-      mglConfigXML = mglConfigXML.Replace("@products", produkteXML)
+      template = template.Replace("@products", produkteXML)
 
-      mglConfigXML = mglConfigXML.Replace("@subtotal", CStr(obj("price")("subTotal")))
+      template = template.Replace("@subtotal", CStr(obj("price")("subTotal")))
 
       Dim lieferkostenItems = obj("price")("deliveryFees")
 
@@ -255,34 +255,34 @@ Public Class ClassDeliveryHeroToLieferservice
         lieferkosten = lieferkosten + lieferkostenValue
       Next
 
-      mglConfigXML = mglConfigXML.Replace("@deliverycosts", lieferkosten)
+      template = template.Replace("@deliverycosts", lieferkosten)
 
-      mglConfigXML = mglConfigXML.Replace("@totalDiscount", 0)
-      mglConfigXML = mglConfigXML.Replace("@total", CStr(obj("price")("grandTotal")))
+      template = template.Replace("@totalDiscount", 0)
+      template = template.Replace("@total", CStr(obj("price")("grandTotal")))
 
       If TypeOf obj("delivery") Is JObject Then
         Dim expectedDeliveryTime = TimestampToDate(obj("delivery")("expectedDeliveryTime"))
-        mglConfigXML = mglConfigXML.Replace("@deliverytime", expectedDeliveryTime)
+        template = template.Replace("@deliverytime", expectedDeliveryTime)
       ElseIf obj("pickup") IsNot Nothing Then
         Dim pickupTime = TimestampToDate(obj("pickup")("pickupTime"))
-        mglConfigXML = mglConfigXML.Replace("@deliverytime", pickupTime)
+        template = template.Replace("@deliverytime", pickupTime)
       Else
-        mglConfigXML = mglConfigXML.Replace("@deliverytime", "")
+        template = template.Replace("@deliverytime", "")
       End If
 
       Dim createdAtTime As DateTime = TimestampToDate(obj("createdAt"))
-      mglConfigXML = mglConfigXML.Replace("@orderdate", createdAtTime)
+      template = template.Replace("@orderdate", createdAtTime)
 
 
       Dim abholung As Boolean = (obj("expeditionType").ToString() = "pickup")
 
-      mglConfigXML = mglConfigXML.Replace("@delivery", Not abholung)
+      template = template.Replace("@delivery", Not abholung)
 
       res.Add(name)
 
       If Not File.Exists(name) Then
         ModuleLog.WriteLog("DeliveryHero: Create File " & name)
-        IO.File.WriteAllText(name, mglConfigXML)
+        IO.File.WriteAllText(name, template)
       Else
         ModuleLog.WriteLog("DeliveryHero: File exists " & name)
       End If
