@@ -21,11 +21,10 @@ Public Class AProClient
 
 	Public Function LoadSettings() As AProSettings
 		Dim cs As New ClassSettings
-		Dim s = New AProSettings With {
+		Return New AProSettings With {
 			.ApiKey = cs.Read("APro_api_key"),
 			.ApiUrl = cs.Read("APro_api_url"), .FolderIn = cs.Read("APro_in")
 		}
-		Return s
 	End Function
 
 	''' <summary>

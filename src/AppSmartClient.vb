@@ -23,15 +23,13 @@ Public Class AppSmartClient
 
         Dim s As New ClassSettings ' IntraSell_DLL.ClassSettings
 
-        Dim settings As New AppSmartSettings With {
+        Return New AppSmartSettings With {
            .Token = s.Read("appsmart_token"),
            .Benutzer = s.Read("appsmart_benutzer"),
            .Passwort = s.Read("appsmart_passwort"),
            .ApiUrl = s.Read("appsmart_api_url"),
            .BranchID_Optional = s.Read("appsmart_branch")
         }
-
-        Return settings
 
     End Function
 
