@@ -152,8 +152,7 @@ Public Class ExtractVorgangBradaVik
 		Dim fileInfo As New FileInfo(kopiertFilename)
 		Dim externerAuftrag As String = fileInfo.Name.Replace(".xml", "")
 
-		Dim intraSellAuftrag As dsVorgang.buchvorgangRow = importVorgang.buchVorgang_Create_Auftrag(ds, system, externerAuftrag)
-		Return intraSellAuftrag
+		Return importVorgang.buchVorgang_Create_Auftrag(ds, system, externerAuftrag)
 	End Function
 
 	Private Sub CreateSourceMoveDirectories(ByVal path As String)
