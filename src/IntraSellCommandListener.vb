@@ -322,8 +322,8 @@ Public Class LieferservicePOSAPIHandler
 
     Public Function SendOrderInfo(orderID As String, info As String, Optional instanzNr As String = "") As String Implements ISystemHandler.SendOrderInfo
         Try
-            Dim tcs = New LieferservicePOSAPIConfirm
-            Return tcs.SendOrderZustellzeit(orderID, info, instanzNr)
+            Dim confirm = New LieferservicePOSAPIConfirm
+            Return confirm.SendOrderZustellzeit(orderID, info, instanzNr)
         Catch ex As Exception
             ModuleLog.WriteLog($"LieferservicePOSAPIHandler.SendOrderInfo error: {ex.Message}")
             Return $"ERROR: {ex.Message}"
@@ -332,8 +332,8 @@ Public Class LieferservicePOSAPIHandler
 
     Public Function SendOrderStatus(orderID As String, status As String, Optional instanzNr As String = "", Optional vorgangInBearbeitung As VorgangInBearbeitung = Nothing) As String Implements ISystemHandler.SendOrderStatus
         Try
-            Dim tcs = New LieferservicePOSAPIConfirm
-            Return tcs.SendOrderStatus(orderID, status, instanzNr)
+            Dim confirm = New LieferservicePOSAPIConfirm
+            Return confirm.SendOrderStatus(orderID, status, instanzNr)
         Catch ex As Exception
             ModuleLog.WriteLog($"LieferservicePOSAPIHandler.SendOrderStatus error: {ex.Message}")
             Return $"ERROR: {ex.Message}"
@@ -347,8 +347,8 @@ Public Class TakeawayPOSAPIHandler
 
     Public Function SendOrderInfo(orderID As String, info As String, Optional instanzNr As String = "") As String Implements ISystemHandler.SendOrderInfo
         Try
-            Dim tcs = New TakeawayPOSAPIConfirm
-            Return tcs.SendOrderZustellzeit(orderID, info, instanzNr)
+            Dim confirm = New TakeawayPOSAPIConfirm
+            Return confirm.SendOrderZustellzeit(orderID, info, instanzNr)
         Catch ex As Exception
             ModuleLog.WriteLog($"TakeawayPOSAPIHandler.SendOrderInfo error: {ex.Message}")
             Return $"ERROR: {ex.Message}"
@@ -357,8 +357,8 @@ Public Class TakeawayPOSAPIHandler
 
     Public Function SendOrderStatus(orderID As String, status As String, Optional instanzNr As String = "", Optional vorgangInBearbeitung As VorgangInBearbeitung = Nothing) As String Implements ISystemHandler.SendOrderStatus
         Try
-            Dim tcs = New TakeawayPOSAPIConfirm
-            Return tcs.SendOrderStatus(orderID, status, instanzNr)
+            Dim confirm = New TakeawayPOSAPIConfirm
+            Return confirm.SendOrderStatus(orderID, status, instanzNr)
         Catch ex As Exception
             ModuleLog.WriteLog($"TakeawayPOSAPIHandler.SendOrderStatus error: {ex.Message}")
             Return $"ERROR: {ex.Message}"
@@ -372,9 +372,9 @@ Public Class HungryLamaHandler
 
     Public Function SendOrderInfo(orderID As String, info As String, Optional instanzNr As String = "") As String Implements ISystemHandler.SendOrderInfo
         Try
-            Dim tcs = New HungryLamaConfirm
+            Dim confirm = New HungryLamaConfirm
             ' This client takes no instance number, so instanzNr is ignored here.
-            Dim response = tcs.SendOrderZustellzeit(orderID, info)
+            Dim response = confirm.SendOrderZustellzeit(orderID, info)
             ' A null reply becomes an error text, so it is still recorded on the order.
             Return If(response IsNot Nothing, response.ToString(), "ERROR: Null response")
         Catch ex As Exception
@@ -388,8 +388,8 @@ Public Class HungryLamaHandler
     ''' </summary>
     Public Function SendOrderStatus(orderID As String, status As String, Optional instanzNr As String = "", Optional vorgangInBearbeitung As VorgangInBearbeitung = Nothing) As String Implements ISystemHandler.SendOrderStatus
         Try
-            Dim tcs = New HungryLamaConfirm
-            Dim response = tcs.SendOrderStatus(vorgangInBearbeitung, orderID, status)
+            Dim confirm = New HungryLamaConfirm
+            Dim response = confirm.SendOrderStatus(vorgangInBearbeitung, orderID, status)
             Return If(response IsNot Nothing, response.ToString(), "ERROR: Null response")
         Catch ex As Exception
             ModuleLog.WriteLog($"HungryLamaHandler.SendOrderStatus error: {ex.Message}")
@@ -455,9 +455,9 @@ Public Class DeliveryHeroPOSPluginHandler
 
     Public Function SendOrderInfo(orderID As String, info As String, Optional instanzNr As String = "") As String Implements ISystemHandler.SendOrderInfo
         Try
-            Dim tcs = New DeliveryHeroPOSPluginConfirm
+            Dim confirm = New DeliveryHeroPOSPluginConfirm
             ' This client takes no instance number, so instanzNr is ignored.
-            Return tcs.SendOrderZustellzeit(orderID, info)
+            Return confirm.SendOrderZustellzeit(orderID, info)
         Catch ex As Exception
             ModuleLog.WriteLog($"DeliveryHeroPOSPluginHandler.SendOrderInfo error: {ex.Message}")
             Return $"ERROR: {ex.Message}"
@@ -466,8 +466,8 @@ Public Class DeliveryHeroPOSPluginHandler
 
     Public Function SendOrderStatus(orderID As String, status As String, Optional instanzNr As String = "", Optional vorgangInBearbeitung As VorgangInBearbeitung = Nothing) As String Implements ISystemHandler.SendOrderStatus
         Try
-            Dim tcs = New DeliveryHeroPOSPluginConfirm
-            Return tcs.SendOrderStatus(orderID, status)
+            Dim confirm = New DeliveryHeroPOSPluginConfirm
+            Return confirm.SendOrderStatus(orderID, status)
         Catch ex As Exception
             ModuleLog.WriteLog($"DeliveryHeroPOSPluginHandler.SendOrderStatus error: {ex.Message}")
             Return $"ERROR: {ex.Message}"
@@ -504,10 +504,10 @@ Public Class AProHandler
 
     Public Function SendOrderInfo(orderID As String, info As String, Optional instanzNr As String = "") As String Implements ISystemHandler.SendOrderInfo
         Try
-            Dim tcs = New AProClient()
+            Dim client = New AProClient()
             ' As with other clients, info is sent through the status call with "NEU" as the
             ' status.
-            Return tcs.SendOrderStatus(orderID, info, "NEU")
+            Return client.SendOrderStatus(orderID, info, "NEU")
         Catch ex As Exception
             ModuleLog.WriteLog($"AProHandler.SendOrderInfo error: {ex.Message}")
             Return $"ERROR: {ex.Message}"
@@ -516,8 +516,8 @@ Public Class AProHandler
 
     Public Function SendOrderStatus(orderID As String, status As String, Optional instanzNr As String = "", Optional vorgangInBearbeitung As VorgangInBearbeitung = Nothing) As String Implements ISystemHandler.SendOrderStatus
         Try
-            Dim tcs = New AProClient()
-            Return tcs.SendOrderStatus(orderID, "0", status)
+            Dim client = New AProClient()
+            Return client.SendOrderStatus(orderID, "0", status)
         Catch ex As Exception
             ModuleLog.WriteLog($"AProHandler.SendOrderStatus error: {ex.Message}")
             Return $"ERROR: {ex.Message}"
@@ -530,8 +530,8 @@ Public Class TalleLorHandler
 
     Public Function SendOrderInfo(orderID As String, info As String, Optional instanzNr As String = "") As String Implements ISystemHandler.SendOrderInfo
         Try
-            Dim tcs = New TalleLorClient()
-            Return tcs.SendOrderStatus(orderID, info, "NEU")
+            Dim client = New TalleLorClient()
+            Return client.SendOrderStatus(orderID, info, "NEU")
         Catch ex As Exception
             ModuleLog.WriteLog($"TalleLorHandler.SendOrderInfo error: {ex.Message}")
             Return $"ERROR: {ex.Message}"
@@ -540,8 +540,8 @@ Public Class TalleLorHandler
 
     Public Function SendOrderStatus(orderID As String, status As String, Optional instanzNr As String = "", Optional vorgangInBearbeitung As VorgangInBearbeitung = Nothing) As String Implements ISystemHandler.SendOrderStatus
         Try
-            Dim tcs = New TalleLorClient()
-            Return tcs.SendOrderStatus(orderID, "0", status)
+            Dim client = New TalleLorClient()
+            Return client.SendOrderStatus(orderID, "0", status)
         Catch ex As Exception
             ModuleLog.WriteLog($"TalleLorHandler.SendOrderStatus error: {ex.Message}")
             Return $"ERROR: {ex.Message}"
