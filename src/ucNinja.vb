@@ -201,10 +201,10 @@ Public Class ucNinja
 
 
     Private Sub ButtonImportfile_Click(sender As Object, e As EventArgs)
-        Dim bdc As OpenFileDialog = New OpenFileDialog
+        Dim dialog As OpenFileDialog = New OpenFileDialog
 
-        bdc.ShowDialog()
-        Dim dFile As String = bdc.FileName
+        dialog.ShowDialog()
+        Dim dFile As String = dialog.FileName
 
         If Not File.Exists(dFile) Then
             Exit Sub
