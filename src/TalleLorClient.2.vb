@@ -15,19 +15,19 @@ Public Class TalleLorClient
         ' created, so every request uses TLS 1.2.
         System.Net.ServicePointManager.SecurityProtocol =
         Net.SecurityProtocolType.Tls12
-        Dim mrpClient As New WebClient
-        mrpClient.Headers.Add("Authorization", "Bearer " + settings.Read("TalleLor_api_key"))
+        Dim wc As New WebClient
+        wc.Headers.Add("Authorization", "Bearer " + settings.Read("TalleLor_api_key"))
 
-        Return mrpClient
+        Return wc
 
     End Function
     Public Function Post(url As String, parameters As System.Collections.Specialized.NameValueCollection) As String
         WriteLog("Call URL " & url)
 
-        Dim mrpClient = GetTalleLorClient()
-        mrpClient.Headers.Add("Content-Type",
+        Dim wc = GetTalleLorClient()
+        wc.Headers.Add("Content-Type",
                               "application/x-www-form-urlencoded")
-        Dim response_data As Byte() = mrpClient.UploadValues(url, "POST", parameters)
+        Dim response_data As Byte() = wc.UploadValues(url, "POST", parameters)
         Return Encoding.UTF8.GetString(response_data)
     End Function
     Public Function DownloadOrdersAsJson()
@@ -116,26 +116,26 @@ Public Class TalleLorClient
         Try
             WriteLog("SendOrderStatus orderID :" & orderID & " Info: " & minuten & " Status: " & Status)
 
-            Dim mrPStatus = "confirmed"
+            Dim newStatus = "confirmed"
             Dim prepTime As Int16 = 0
             If IsNumeric(minuten) Then
                 Try
                     ' "12.5" rounds to 12. A value above 32767 overflows Int16, is caught, and
                     ' leaves the status at "confirmed".
                     prepTime = CInt(minuten)
-                    mrPStatus = "preparing"
+                    newStatus = "preparing"
                 Catch ex As Exception
 
                 End Try
             End If
-            If Status = "ZUGESTELLT" Then mrPStatus = "delivered" Else If Status = "NICHT ZUGESTELLT" Then mrPStatus = "cancelled"
+            If Status = "ZUGESTELLT" Then newStatus = "delivered" Else If Status = "NICHT ZUGESTELLT" Then newStatus = "cancelled"
 
             Dim url = settings.Read("TalleLor_api_url") + "update_order_status"
 
             Dim parameters As New NameValueCollection()
 
             parameters.Add("order_id", orderID)
-            parameters.Add("status", mrPStatus)
+            parameters.Add("status", newStatus)
 
 
             Dim Response As String = Post(url, parameters)
