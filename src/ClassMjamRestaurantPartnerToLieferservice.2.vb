@@ -170,7 +170,7 @@ Public Class ClassMjamRestaurantPartnerToLieferservice
                 product = product.Replace("@product_categoryname", categoryname)
 
                 '' HIER MODIFIERS EINFÜGEN IN SIDEDISHES
-                Dim sidedishents = ""
+                Dim sidedishes = ""
                 If item("modifiers") IsNot Nothing Then
                     '' modifier können zugeordnet sein zu artikel
                     For Each modifier In item("modifiers")
@@ -179,10 +179,10 @@ Public Class ClassMjamRestaurantPartnerToLieferservice
 "    <price>@sidedish_price</price>" & vbNewLine & "  </sidedish>"
                         sidedishobj = sidedishobj.Replace("@sidedish_name", modifier("name"))
                         sidedishobj = sidedishobj.Replace("@sidedish_price", modifier("price"))
-                        sidedishents += sidedishobj
+                        sidedishes += sidedishobj
                     Next
                 End If
-                product = product.Replace("@sidedishes", sidedishents)
+                product = product.Replace("@sidedishes", sidedishes)
 
                 products += product
             Next
