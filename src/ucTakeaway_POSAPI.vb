@@ -58,8 +58,8 @@ Public Class ucTakeaway_POSAPI
 
     Private Sub Login()
         Try
-            Dim mqttSettings As Boolean = settings.ReadBoolean($"takeaway_POSAPI_aktiv{InstanzNr}")
-            If mqttSettings = True Then
+            Dim aktiv As Boolean = settings.ReadBoolean($"takeaway_POSAPI_aktiv{InstanzNr}")
+            If aktiv = True Then
                 Dim takeawaySettings As TakeawaySettings = client.GetConnectionSettings(InstanzNr)
                 Dim loginTask As Task(Of String) = client.Login(takeawaySettings)
             End If
