@@ -236,8 +236,8 @@ Public Class ClassAppSmartToLieferservice
     ''' gives 0, because TryParse sets the result to 0 on failure.
     ''' </summary>
     Public Shared Function ToDecimal(ByVal dblStr As String) As Decimal
-        Dim res As Decimal = CType(0, Decimal)
-        Dim dblRes As Double = CType(res, Double)
+        Dim res As Decimal = 0
+        Dim dblRes As Double = res
         Double.TryParse(dblStr, NumberStyles.AllowCurrencySymbol Or NumberStyles.AllowParentheses Or NumberStyles.AllowThousands Or NumberStyles.AllowLeadingSign Or NumberStyles.AllowDecimalPoint Or NumberStyles.AllowTrailingSign Or NumberStyles.AllowLeadingWhite Or NumberStyles.AllowTrailingWhite Or NumberStyles.AllowExponent, CultureInfo.InvariantCulture, dblRes)
         res = CType(dblRes, Decimal)
         Return res
